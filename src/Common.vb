@@ -253,6 +253,42 @@ Module Common
     Friend Declare Function BringWindowToTop Lib "user32.dll" (ByVal hWnd As IntPtr) As Boolean
     Friend Declare Function SetForegroundWindow Lib "user32.dll" (ByVal hWnd As IntPtr) As Boolean
 
+    ''' <summary>
+    ''' Fills aOpCodes: name and size in bytes of every opcode the models use; other values keep
+    ''' BGL_ERROR and size 0, which the code walkers treat as unknown.
+    ''' </summary>
+    Friend Sub Initialize_OpCodes()
+        Dim aKnown(,) As Object = {
+            {OPCODE_BGL_NOOP, "NOOP", 2}, {OPCODE_BGL_JUMP, "JUMP", 4}, {OPCODE_BGL_DEFRES, "DEFRES", 4},
+            {OPCODE_BGL_IFIN2, "IFIN2", 16}, {OPCODE_BGL_RETURN, "RETURN", 2}, {OPCODE_BGL_CALL, "CALL", 4},
+            {OPCODE_BGL_IFIN1, "IFIN1", 10}, {OPCODE_BGL_SETWRD, "SETWRD", 6}, {OPCODE_BGL_SUPER_SCALE, "SUPER_SCALE", 10},
+            {OPCODE_BGL_IFMSK, "IFMSK", 8}, {OPCODE_BGL_VPOSITION, "VPOSITION", 12}, {OPCODE_BGL_VINSTANCE, "VINSTANCE", 6},
+            {OPCODE_BGL_SHADOW_VPOSITION, "SHADOW_VPOSITION", 12}, {OPCODE_BGL_SHADOW_VICALL, "SHADOW_VICALL", 6},
+            {OPCODE_BGL_POINT_VICALL, "POINT_VICALL", 22}, {OPCODE_BGL_VSCALE, "VSCALE", 14}, {OPCODE_BGL_IFSIZEV, "IFSIZEV", 8},
+            {OPCODE_BGL_RESCALE, "RESCALE", 14}, {OPCODE_BGL_JUMP32, "JUMP32", 6}, {OPCODE_BGL_VAR_BASE32, "VAR_BASE32", 6},
+            {OPCODE_BGL_CALL32, "CALL32", 6}, {OPCODE_BGL_VFILE_MARKER, "VFILE_MARKER", 4}, {OPCODE_BGL_CRASH_START, "CRASH_START", -1},
+            {OPCODE_BGL_INTERPOLATE, "INTERPOLATE", 20}, {OPCODE_BGL_OVERRIDE, "OVERRIDE", 4}, {OPCODE_BGL_ZBIAS, "ZBIAS", 4},
+            {OPCODE_BGL_ANIMATE, "ANIMATE", 18}, {OPCODE_BGL_TRANSFORM_END, "TRANSFORM_END", 2},
+            {OPCODE_BGL_TRANSFORM_MATRIX, "TRANSFORM_MATRIX", 66}, {OPCODE_BGL_TAG, "TAG", 22}, {OPCODE_BGL_LIGHT, "LIGHT", 42},
+            {OPCODE_BGL_IFINF1, "IFINF1", 16}, {OPCODE_BGL_TEXTURE_SIZE, "TEXTURE_SIZE", 6}, {OPCODE_BGL_VERTEX_LIST, "VERTEX_LIST", -1},
+            {OPCODE_BGL_MATERIAL_LIST, "MATERIAL_LIST", -1}, {OPCODE_BGL_TEXTURE_LIST, "TEXTURE_LIST", -1},
+            {OPCODE_BGL_SET_MATERIAL, "SET_MATERIAL", 6}, {OPCODE_BGL_DRAW_TRIANGLE_LIST, "DRAW_TRIANGLE_LIST", -1},
+            {OPCODE_BGL_DRAW_LINE_LIST, "DRAW_LINE_LIST", -1}, {OPCODE_BGL_DRAW_POINT_LIST, "DRAW_POINT_LIST", -1},
+            {OPCODE_BGL_BEGIN, "BEGIN", 6}, {OPCODE_BGL_END, "END", 2}, {OPCODE_BGL_MOUSERECT_LIST, "MOUSERECT_LIST", -1},
+            {OPCODE_BGL_SET_MOUSERECT, "SET_MOUSERECT", 4}, {OPCODE_BGL_SET_MATERIAL_ANIMATE, "SET_MATERIAL_ANIMATE", 10},
+            {OPCODE_BGL_MODWORD, "MODWORD", 8}, {OPCODE_BGL_ANIMATE_INDIRECT, "ANIMATE_INDIRECT", 14},
+            {OPCODE_BGL_SET_MATRIX_INDIRECT, "SET_MATRIX_INDIRECT", 4}, {OPCODE_BGL_TRANSFORM_INDIRECT, "TRANSFORM_INDIRECT", 14}}
+        Dim i As Integer
+
+        For i = 0 To aOpCodes.GetUpperBound(0)
+            aOpCodes(i) = New SOPCODE(BGL_ERROR, 0)
+        Next
+        For i = 0 To aKnown.GetUpperBound(0)
+            aOpCodes(aKnown(i, 0)) = New SOPCODE(aKnown(i, 1), aKnown(i, 2))
+        Next
+
+    End Sub
+
     Friend Function OpCodeSize(nOpCode As Integer, ByRef data() As Byte, iOffset As Integer) As Integer
 
         Dim iSize As Integer
