@@ -4,7 +4,7 @@ Imports System.Reflection
 Imports Make_Static_Model
 
 ''' <summary>
-''' Makes the sample aircraft folder (aircraft.cfg with two titles, model\model.cfg, the model
+''' Makes the sample aircraft folder (aircraft.cfg with two titles, model\Model.cfg, the model
 ''' .mdl and two texture folders), shared by the tests and the simulator stand-in in stubs/fs9.
 ''' The model's DICT takes its GUIDs from the program's own parameter dictionary.
 ''' </summary>
@@ -23,7 +23,9 @@ Public Module SampleAircraft
             "[fltsim.1]" & vbCrLf & "title=Sample Jet Red" & vbCrLf & "model=" & vbCrLf & "texture=2" & vbCrLf & "atc_id=N456SA" & vbCrLf & vbCrLf &
             "[general]" & vbCrLf & "category=airplane" & vbCrLf & vbCrLf &
             "[contact_points]" & vbCrLf & "static_cg_height=6.56" & vbCrLf & "static_pitch=2.5" & vbCrLf)
-        File.WriteAllText(Path.Combine(sFolder, "model", "model.cfg"), "[models]" & vbCrLf & "normal=sample_jet" & vbCrLf)
+        ' The program looks for Aircraft.cfg and reads aircraft.cfg: on a case-sensitive file system both are there.
+        File.Copy(Path.Combine(sFolder, "aircraft.cfg"), Path.Combine(sFolder, "Aircraft.cfg"))
+        File.WriteAllText(Path.Combine(sFolder, "model", "Model.cfg"), "[models]" & vbCrLf & "normal=sample_jet" & vbCrLf)
         File.WriteAllBytes(Path.Combine(sFolder, "model", "sample_jet.mdl"), MakeModel())
         For Each sTexture As String In New String() {"texture.1", "texture.2"}
             Directory.CreateDirectory(Path.Combine(sFolder, sTexture))
