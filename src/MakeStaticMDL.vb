@@ -68,7 +68,7 @@ Module MakeStaticMDL
                         If sName = "" Then Continue For
                         If (BitConverter.ToInt32(code, iEntry) And &HF00) = TEXTURE2_NIGHT And Not SAMM.chkNightTextures.Checked Then
                             ' A night texture left out is no longer referenced at all.
-                            CopyBytes(New Byte(SIZE_TEXTURE - 1) {}, code, 0, iEntry, SIZE_TEXTURE)
+                            CopyBytes(New Byte(SIZE_TEXTURE - 1) {}, code, 0, (iEntry), SIZE_TEXTURE)
                             Continue For
                         End If
                         If sName.Equals(DECAL_NNUMBER, StringComparison.OrdinalIgnoreCase) Then
@@ -140,7 +140,7 @@ Module MakeStaticMDL
 
     Private Sub FillNoops(ByRef code() As Byte, ByVal iOffset As Integer, ByVal nSize As Integer)
         For iOffset = iOffset To iOffset + nSize - 2 Step 2
-            CopyBytes(BitConverter.GetBytes(OPCODE_BGL_NOOP), code, 0, iOffset, 2)
+            CopyBytes(BitConverter.GetBytes(OPCODE_BGL_NOOP), code, 0, (iOffset), 2)
         Next
     End Sub
 
@@ -205,7 +205,7 @@ Module MakeStaticMDL
                     nOccurrence += 1
                     iList = FindOpCode(OPCODE_BGL_TEXTURE_LIST, model, nOccurrence)
                 Loop
-                CopyBytes(model, data, 0, iModel, model.Length)
+                CopyBytes(model, data, 0, (iModel), model.Length)
             End If
         Next
         SaveMdlFile(sPathBgl, data, nBytes, False)

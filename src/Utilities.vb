@@ -121,10 +121,11 @@ Module Utilities
         Dim index, stringStart As Integer
         Dim fn As String
 
-        ' The split point is the last backslash, or, when there is none, the first colon.
+        ' The split point is the last backslash (or slash, as Mono gives paths), or, when there is
+        ' none, the first colon.
         ' "C:\a\b.mdl" gives "C:\a", "b" and "mdl". "C:b.txt" gives "C:", "b" and "txt". The
         ' directory never carries a trailing backslash.
-        index = sPath.LastIndexOf("\")
+        index = sPath.LastIndexOfAny("\/".ToCharArray())
         If index < 0 Then index = sPath.IndexOf(":")
         ' Passing Nothing for any output argument skips it. Any other string, even a blank one,
         ' receives the result.
@@ -156,7 +157,7 @@ Module Utilities
     Friend Function GetFolder(ByVal sPath As String) As String
         Dim index As Integer
         ' Same split rule as ParseFilePath. The result carries no trailing backslash.
-        index = sPath.LastIndexOf("\")
+        index = sPath.LastIndexOfAny("\/".ToCharArray())
         If index < 0 Then index = sPath.IndexOf(":")
         If index >= 0 Then
             Return sPath.Substring(0, index)
@@ -168,7 +169,7 @@ Module Utilities
     Friend Function GetLastPathElement(ByRef sPath As String) As String
         Dim index As Integer
         If Not (sPath Is Nothing) Then
-            index = sPath.LastIndexOf("\")
+            index = sPath.LastIndexOfAny("\/".ToCharArray())
             If index < 0 Then index = sPath.IndexOf(":")
             ' With no separator, index is -1 and the whole string is returned.
             GetLastPathElement = sPath.Substring(index + 1)
