@@ -5,7 +5,7 @@ set -euo pipefail
 cd "$(dirname "$0")"
 dotnet build -nologo -v q MakeStaticModel.Tests.vbproj
 cd bin
-mono xunit.console.exe MakeStaticModel.Tests.dll -parallel none -noshadow 2>&1 | tee /tmp/samm-tests.log | grep -v "^  at \|ThreadAbortException"
+mono xunit.console.exe MakeStaticModel.Tests.dll -parallel none -noappdomain 2>&1 | tee /tmp/samm-tests.log | grep -v "^  at \|ThreadAbortException"
 summary=$(grep -E "Total: [0-9]+, Errors: [0-9]+, Failed: [0-9]+" /tmp/samm-tests.log)
 passed=$(echo "$summary" | sed -E 's/.*Total: ([0-9]+), Errors: ([0-9]+), Failed: ([0-9]+), Skipped: ([0-9]+).*/\1 \2 \3 \4/')
 read -r total errors failed skipped <<<"$passed"
