@@ -42,7 +42,7 @@ Partial Module ParamBlk
             New SDICT("static_cg_height", "Float32", "{9CF345F1-16A1-4AC3-955D-E1D9490E15FB}", Nothing, 0),
             New SDICT("static_pitch", "Float32", "{9F5B2B27-4410-42F4-931A-9E6573B20775}", Nothing, 0),
             New SDICT("model_scale", "Int32", "{64E61646-3AEA-47B4-8E21-961A41259B43}", Nothing, 1),
-            New SDICT("nnumber", "Char", "{DD3DF155-1FD3-45D5-95D9-B97DD1066612}", Nothing, ""),
+            New SDICT("nnumber", "CHAR", "{DD3DF155-1FD3-45D5-95D9-B97DD1066612}", Nothing, ""),
             New SDICT("l_gear", "Float32", "{67260058-6695-43A5-B6AB-7CB2B48D7105}", Nothing, 150),
             New SDICT("r_gear", "Float32", "{AFE6FB3B-4505-42A0-A04A-57E87BD6DAFA}", Nothing, 150),
             New SDICT("c_gear", "Float32", "{1114105B-C95A-4DDA-A836-346B7DCB232C}", Nothing, 150),

@@ -962,8 +962,8 @@ Public Class SAMM
                             'Load the saved parameters
                             RestoreParamBlk(data_Static, nLoc_Static + 8 + BitConverter.ToInt32(data_Static, nLoc_Static + 10))
 
-                            nStatic_cg_Height_M = GetParameterValue_Int(44)
-                            nStatic_Pitch = GetParameterValue_Int(48)
+                            nStatic_cg_Height_M = GetParameterValue_Sng(44)
+                            nStatic_Pitch = GetParameterValue_Sng(48)
                             nScale = GetParameterValue_Int(146)
 
 

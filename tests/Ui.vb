@@ -70,6 +70,9 @@ Public Module Ui
         Main.Show()
         Main.tbACFolder.Text = sFolder
         Raise(Main.tbACFolder, "LostFocus")
+        ' Focus leaving the folder box for real reads the folder again: let that happen first.
+        Main.cbAircraft.Focus()
+        Application.DoEvents()
         Main.cbAircraft.SelectedIndex = nTitle
         Application.DoEvents()
     End Sub
