@@ -29,24 +29,27 @@ Partial Class Listing
         '
         'rbBoth
         '
-        Me.rbBoth.AutoSize = True
+        Me.rbBoth.AutoSize = False
         Me.rbBoth.Checked = True
         Me.rbBoth.Location = New System.Drawing.Point(12, 12)
         Me.rbBoth.Name = "rbBoth"
+        Me.rbBoth.Size = New System.Drawing.Size(60, 20)
         Me.rbBoth.Text = "Both"
         '
         'rbAC
         '
-        Me.rbAC.AutoSize = True
+        Me.rbAC.AutoSize = False
         Me.rbAC.Location = New System.Drawing.Point(80, 12)
         Me.rbAC.Name = "rbAC"
+        Me.rbAC.Size = New System.Drawing.Size(75, 20)
         Me.rbAC.Text = "Aircraft"
         '
         'rbStatic
         '
-        Me.rbStatic.AutoSize = True
+        Me.rbStatic.AutoSize = False
         Me.rbStatic.Location = New System.Drawing.Point(160, 12)
         Me.rbStatic.Name = "rbStatic"
+        Me.rbStatic.Size = New System.Drawing.Size(70, 20)
         Me.rbStatic.Text = "Static"
         '
         'btnShow
@@ -85,6 +88,7 @@ Partial Class Listing
         Me.Controls.Add(Me.btnSave)
         Me.Controls.Add(Me.lbListing)
         Me.Name = "Listing"
+        Me.StartPosition = System.Windows.Forms.FormStartPosition.Manual
         Me.Text = "SAMM - Listings and Tools"
         Me.ResumeLayout(False)
         Me.PerformLayout()

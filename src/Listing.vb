@@ -13,6 +13,7 @@ Public Class Listing
     Public Shared Sub Open()
         If frmListing Is Nothing OrElse frmListing.IsDisposed Then
             frmListing = New Listing
+            frmListing.Location = New Point(SAMM.Right, SAMM.Top)
         End If
         frmListing.Show()
     End Sub
