@@ -89,6 +89,15 @@ Public Class SaveScenery
     ''' </summary>
     Private Sub rbDDdd_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles rbDDdddd.CheckedChanged, rbDDMMmm.CheckedChanged, rbDDMMSS.CheckedChanged, rbFt.CheckedChanged, rbM.CheckedChanged
 
+        ' The chosen formats are kept for the next placement and written to SAMM.ini.
+        If sender Is rbFt Or sender Is rbM Then
+            Common.bUnits_Alt_Ft = rbFt.Checked
+        Else
+            Common.bPosn_DDdddd = rbDDdddd.Checked
+            Common.bPosn_DDMMmm = rbDDMMmm.Checked
+            Common.bPosn_DDMMSS = rbDDMMSS.Checked
+        End If
+
         Call DisplayPos()
         EnableControls()
 

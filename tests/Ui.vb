@@ -6,12 +6,14 @@ Imports Make_Static_Model
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' Runs the program's forms on one UI thread, as the program does, and answers its message boxes:
-''' each box's text goes into Messages and it is closed with Reply.
+''' Runs the program's forms on one UI thread, as the program does, and answers its message boxes
+''' (each box's text goes into Messages and it is closed with Reply) and other dialogs (Handlers).
 ''' </summary>
 Public Module Ui
     Public Messages As New List(Of String)
     Public Reply As DialogResult = DialogResult.OK
+    ' What a user does in a dialog, by the dialog's form type name; each runs once.
+    Public Handlers As New Dictionary(Of String, Action(Of Form))
     Private host As Form
 
     Public ReadOnly Property Main As SAMM
@@ -52,7 +54,12 @@ Public Module Ui
 
     Private Sub Answer(ByVal sender As Object, ByVal e As EventArgs)
         For Each frm As Form In Application.OpenForms.Cast(Of Form).ToList()
-            If frm.GetType().Name = "MessageBoxForm" Then
+            If Handlers.ContainsKey(frm.GetType().Name) And frm.Visible Then
+                Dim handler As Action(Of Form) = Handlers(frm.GetType().Name)
+                Handlers.Remove(frm.GetType().Name)
+                ' Posted, so that this tick ends and the dialogs the handler opens are answered too.
+                frm.BeginInvoke(handler, frm)
+            ElseIf frm.GetType().Name = "MessageBoxForm" Then
                 Messages.Add(CStr(frm.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frm)))
                 frm.DialogResult = Reply
             End If
