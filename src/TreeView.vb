@@ -774,7 +774,8 @@ Public Class TreeView
         'closest node name not found as either found (if the exact node is found) or the closest
         'approximation.  Note: If return is True, all nodes under the top-level highest level open folder
         'specified have been expanded.
-        If (sOpenAtPath & "\").StartsWith(tvn.FullPath & "\", StringComparison.InvariantCultureIgnoreCase) Then
+        ' Mono gives paths with "/", the tree joins its nodes with "\".
+        If (sOpenAtPath.Replace("/", "\") & "\").StartsWith(tvn.FullPath & "\", StringComparison.InvariantCultureIgnoreCase) Then
             ' Expand raises AfterExpand, which lists the children synchronously, so tvn.Nodes is
             ' filled before the loop below runs.
             tvn.Expand()
@@ -808,6 +809,8 @@ Public Class TreeView
                     tvn.SelectedImageKey = "folder_open"
                 End If
                 Dim sFolder As String = tvn.FullPath
+                ' Under Mono the one drive is "/", whose node text is empty.
+                If sFolder = "" Then sFolder = "\"
                 ' A two-character FullPath is a drive node such as "C:". A bare "C:" names the
                 ' current directory on that drive, not its root, so the current directory is set
                 ' to "C:\" first.
