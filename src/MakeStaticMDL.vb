@@ -86,13 +86,7 @@ Module MakeStaticMDL
             iOffset += nSize
         Loop
 
-        MakeDecal(GetTexturePath() & "\" & DECAL_USER, SAMM.chkDecal.Checked)
-
         ' The pose slots read back on reopen, and the shadow flag of gen_model.
-        If aParam.Count() < OFFSET_PARAM_SCALE + 4 Then
-            ReDim Preserve aParam(OFFSET_PARAM_SCALE + 3)
-            aParam(0).Value = aParam.Count()
-        End If
         aParam(OFFSET_PARAM_STATIC_CG_HEIGHT) = New SPARAM(STR_PARAM_STATIC_CG_HEIGHT, "Float32", Nothing, nStatic_cg_Height_M, 4)
         aParam(OFFSET_PARAM_STATIC_PITCH) = New SPARAM(STR_PARAM_STATIC_PITCH, "Float32", Nothing, nStatic_Pitch, 4)
         aParam(OFFSET_PARAM_SCALE) = New SPARAM("model_scale", "Int32", Nothing, nScale, 4)
@@ -163,7 +157,7 @@ Module MakeStaticMDL
     ''' With Enable Decal, draws the registration (the nnumber parameter) on a bitmap in the
     ''' model's texture folder; without it, no such file stays there.
     ''' </summary>
-    Private Sub MakeDecal(ByVal sPath As String, ByVal bDecal As Boolean)
+    Friend Sub MakeDecal(ByVal sPath As String, ByVal bDecal As Boolean)
         Dim iParam As Integer = GetParameterIndex("nnumber")
         Dim sNNumber As String = If(iParam >= 0, CStr(aParam(iParam).Value), sNNumber_Old)
 

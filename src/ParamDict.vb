@@ -2,7 +2,8 @@ Partial Module ParamBlk
 
     ''' <summary>
     ''' Sets up the dictionary of known parameters and their flags, and starts aParam afresh with slot 0
-    ''' (the block length) only, so a new model never keeps the slots of the one before.
+    ''' (the block length) and the static model's own slots only, so a new model never keeps the
+    ''' slots of the one before.
     ''' </summary>
     Friend Sub InitParams(ByVal bFullInit As Boolean)
         Dim aFlags_Gen_Model() As SFLAGS = {New SFLAGS(GEN_MODEL_INSIDE, "Inside"), New SFLAGS(GEN_MODEL_OUTSIDE, "Outside"),
@@ -91,8 +92,14 @@ Partial Module ParamBlk
             New SDICT("prop3", "Float32", "{6EBAA23E-2F8D-4561-A92C-CDAC6485E35F}", Nothing, 0)}
         aKnown.CopyTo(aDict, 0)
 
-        ReDim aParam(0)
-        aParam(0) = New SPARAM("", "", Nothing, 1, 1)
+        ' The slots a static model keeps (cg height, pitch, scale) are always there, so a reopen
+        ' reads them back even when the aircraft's DICT leaves them out.
+        ReDim aParam(OFFSET_PARAM_SCALE + 3)
+        aParam(0) = New SPARAM("", "", Nothing, aParam.Count(), 1)
+        Dim aSlots() As Integer = {OFFSET_PARAM_STATIC_CG_HEIGHT, OFFSET_PARAM_STATIC_PITCH, OFFSET_PARAM_SCALE}
+        For i = 0 To 2
+            aParam(aSlots(i)) = New SPARAM(aKnown(6 + i).Name, aKnown(6 + i).Type, Nothing, aKnown(6 + i).Value, 4)
+        Next
     End Sub
 
 End Module

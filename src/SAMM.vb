@@ -781,7 +781,7 @@ Public Class SAMM
                         listBadOpcodes.Clear()
 
                         'Remove quotes; use "_" for "/" and "^" for other invalid file characters.
-                        chInvalid = Path.GetInvalidFileNameChars()              '2020-05-01
+                        chInvalid = Path.GetInvalidFileNameChars().Union("""<>|:*?\").ToArray()              '2020-05-01
                         sName_Static = sTitle
                         nIndex = 0
                         ' Each Replace changes every copy of that character at once. Quotes
@@ -1269,7 +1269,7 @@ Public Class SAMM
     ''' <summary>
     ''' Writes the static .mdl, a copy of the aircraft model as "ACFile;&lt;name&gt;", and
     ''' TextureFilesUsed.txt into Models\&lt;base name&gt;, then moves textures to
-    ''' GetTexturePath(). AndAlso stops at the first failed write, so later files are not
+    ''' GetTexturePath() and writes (Enable Decal) or removes the decal bitmap there. AndAlso stops at the first failed write, so later files are not
     ''' written. Returns False unless every step got through.
     ''' </summary>
     Private Function SaveModelFile() As Boolean
@@ -1374,6 +1374,7 @@ Public Class SAMM
                     Next
                 End If
             End If
+            MakeDecal(sTextures_Target & "\" & DECAL_USER, chkDecal.Checked)
 
             'Making the .mdl was successful.  Save has been committed.
             sPath_LastSavedMdl = sTargetFile

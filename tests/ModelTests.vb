@@ -44,6 +44,8 @@ Public Class ModelTests
                              File.ReadAllLines(Path.Combine(sModels, "TextureFilesUsed.txt")))
                 Assert.True(File.Exists(Path.Combine(sModels, "texture", "Sample Jet Blue;2", "sample_wing.bmp")))
                 Assert.True(File.Exists(Path.Combine(sModels, "texture", "Sample Jet Blue;2", "Decal_User_Decal.bmp")))
+                ' Enable Decal ticked before the version was typed leaves no folder for the unsaved name.
+                Assert.Equal({"Sample Jet Blue;2"}, Directory.GetDirectories(Path.Combine(sModels, "texture")).Select(Function(s) Path.GetFileName(s)))
                 Assert.Contains(Messages, Function(s) s.Contains("sample_gear.bmp"))
                 ' The saved block holds the pose: gear up is 0, and the cg height is in metres.
                 Dim iBGL As Integer = Common.FindSectionInRIFF(data, 0, "BGL ")
@@ -75,6 +77,24 @@ Public Class ModelTests
                 Assert.True(Main.rbAnimations_Custom.Checked)
                 Assert.DoesNotContain("l_spoiler", listAnimations_Selected)
                 Assert.Equal(saved, data_Static)
+                ' Saved again without Enable Decal, the texture folder holds no decal bitmap.
+                Click(Main.chkDecal)
+                Main.btnSave_mdl.PerformClick()
+                Assert.False(File.Exists(Path.Combine(sModels, "texture", "Sample Jet Blue;3", "Decal_User_Decal.bmp")))
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub AReopenedModelKeepsLiftPitchAndScaleThatTheAircraftsDictLeavesOut()
+        Run(Sub()
+                If Directory.Exists(sModels) Then Directory.Delete(sModels, True)
+                PickTitle(SampleFolder(False), 0)
+                Main.btnSave_mdl.PerformClick()
+                Dim sPath As String = Path.Combine(sModels, "Sample Jet Blue.mdl")
+                Dim saved() As Byte = File.ReadAllBytes(sPath)
+                OpenStatic(sPath)
+                Main.btnSave_mdl.PerformClick()
+                Assert.Equal(saved, File.ReadAllBytes(sPath))
             End Sub)
     End Sub
 

@@ -48,10 +48,10 @@ Public Class RuleTests
         Assert.Equal("Float32", ParamBlk.aParam(72).Type)
         Assert.Equal(0, ParamBlk.aParam(72).Value)
         Assert.Equal("static_cg_height", ParamBlk.aParam(ParamBlk.OFFSET_PARAM_STATIC_CG_HEIGHT).Name)
-        ' A new model starts afresh.
+        ' A new model starts afresh, with the static model's own slots only.
         Common.data_AC = System.Text.Encoding.ASCII.GetBytes("RIFF").Concat(BitConverter.GetBytes(4)).Concat(System.Text.Encoding.ASCII.GetBytes("MDL8")).Concat(New Byte(15) {}).ToArray()
         ParamBlk.InitParamBlk(True)
-        Assert.Equal(1, ParamBlk.aParam.Count())
+        Assert.Equal({"static_cg_height", "static_pitch", "model_scale"}, ParamBlk.aParam.Where(Function(p) p.Name <> "").Select(Function(p) p.Name))
     End Sub
 
 End Class

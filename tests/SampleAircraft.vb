@@ -9,24 +9,24 @@ Imports Make_Static_Model
 ''' The model's DICT takes its GUIDs from the program's own parameter dictionary.
 ''' </summary>
 Public Module SampleAircraft
-    Public ReadOnly Titles As String() = {"Sample Jet Blue", "Sample Jet Red"}
+    Public ReadOnly Titles As String() = {"Sample Jet Blue", "Sample Jet Red ""Heavy"""}
     Public ReadOnly Textures As String() = {"sample_body.bmp", "sample_wing.bmp", "DECAL_NNUMBER.BMP", "sample_body_lm.bmp", "sample_gear.bmp"}
     Public Const MISSING_TEXTURE As String = "sample_gear.bmp"
 
     Private code As New List(Of Byte)
     Private offsets As New Dictionary(Of String, Integer)
 
-    Public Sub WriteFolder(ByVal sFolder As String)
+    Public Sub WriteFolder(ByVal sFolder As String, Optional ByVal bPoseSlots As Boolean = True)
         Directory.CreateDirectory(Path.Combine(sFolder, "model"))
         File.WriteAllText(Path.Combine(sFolder, "aircraft.cfg"),
             "[fltsim.0]" & vbCrLf & "title=Sample Jet Blue" & vbCrLf & "model=" & vbCrLf & "texture=1" & vbCrLf & "atc_id=N123SA" & vbCrLf & vbCrLf &
-            "[fltsim.1]" & vbCrLf & "title=Sample Jet Red" & vbCrLf & "model=" & vbCrLf & "texture=2" & vbCrLf & "atc_id=N456SA" & vbCrLf & vbCrLf &
+            "[fltsim.1]" & vbCrLf & "title=Sample Jet Red ""Heavy""" & vbCrLf & "model=" & vbCrLf & "texture=2" & vbCrLf & "atc_id=N456SA" & vbCrLf & vbCrLf &
             "[general]" & vbCrLf & "category=airplane" & vbCrLf & vbCrLf &
             "[contact_points]" & vbCrLf & "static_cg_height=6.56" & vbCrLf & "static_pitch=2.5" & vbCrLf)
         ' The program looks for Aircraft.cfg and reads aircraft.cfg: on a case-sensitive file system both are there.
         File.Copy(Path.Combine(sFolder, "aircraft.cfg"), Path.Combine(sFolder, "Aircraft.cfg"))
         File.WriteAllText(Path.Combine(sFolder, "model", "Model.cfg"), "[models]" & vbCrLf & "normal=sample_jet" & vbCrLf)
-        File.WriteAllBytes(Path.Combine(sFolder, "model", "sample_jet.mdl"), MakeModel())
+        File.WriteAllBytes(Path.Combine(sFolder, "model", "sample_jet.mdl"), MakeModel(bPoseSlots))
         For Each sTexture As String In New String() {"texture.1", "texture.2"}
             Directory.CreateDirectory(Path.Combine(sFolder, sTexture))
             For Each sName As String In Textures
@@ -79,7 +79,8 @@ Public Module SampleAircraft
         Emit(CShort(&HAE))
     End Sub
 
-    Public Function MakeModel() As Byte()
+    ''' <summary>Without bPoseSlots the DICT leaves out static_cg_height, static_pitch and model_scale.</summary>
+    Public Function MakeModel(Optional ByVal bPoseSlots As Boolean = True) As Byte()
         Dim dict As New List(Of Byte)
         Dim aParams(,) As Object = {{"gen_model", 2, 4, 4}, {"crash_check", 6, 8, 2}, {"parts_visible", 6, 10, 2},
             {"l_gear", 1, 12, 4}, {"r_gear", 1, 16, 4}, {"c_gear", 1, 20, 4}, {"l_spoiler", 1, 24, 4}, {"r_spoiler", 1, 28, 4},
@@ -91,6 +92,7 @@ Public Module SampleAircraft
         code.Clear()
         For i As Integer = 0 To aParams.GetUpperBound(0)
             offsets(aParams(i, 0)) = aParams(i, 2)
+            If Not bPoseSlots And {44, 48, 146}.Contains(aParams(i, 2)) Then Continue For
             dict.AddRange(BitConverter.GetBytes(CInt(aParams(i, 1))))
             dict.AddRange(BitConverter.GetBytes(CInt(aParams(i, 2))))
             dict.AddRange(BitConverter.GetBytes(CInt(aParams(i, 3))))

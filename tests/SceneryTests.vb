@@ -66,28 +66,29 @@ Public Class SceneryTests
         Dim sScenery As String = NewFolder()
         Run(Sub()
                 SavedModel("Sample Jet Blue", 0)
-                SavedModel("Sample Jet Red", 1)
+                ' The title Sample Jet Red "Heavy" gives a name without quotes, which the XML can hold.
+                SavedModel("Sample Jet Red Heavy", 1)
                 Common.sPath_Library_Save = sScenery
                 Handlers("DialogForm") = AddressOf ChooseFolder
                 Handlers("MakeLibrary") = Sub(frm)
                                               Dim dlg As MakeLibrary = CType(frm, MakeLibrary)
                                               dlg.lbBaseFolders.SelectedItems.Add("Sample Jet Blue")
-                                              dlg.lbBaseFolders.SelectedItems.Add("Sample Jet Red")
+                                              dlg.lbBaseFolders.SelectedItems.Add("Sample Jet Red Heavy")
                                               dlg.tbLibraryName.Text = "Jets"
                                               dlg.chkSaveAsScenery.Checked = True
                                               dlg.btnGo.PerformClick()
                                           End Sub
                 Main.btnMakeLibrary.PerformClick()
                 Dim sLibrary As String = Path.Combine(Application.StartupPath, "Libraries", "Jets")
-                Assert.Contains("Models\Sample Jet Red\Sample Jet Red.mdl", File.ReadAllText(Path.Combine(sLibrary, "Jets.xml")))
-                Assert.Equal({"Sample Jet Blue/texture/Sample Jet Blue", "Sample Jet Red/texture/Sample Jet Red"}, File.ReadAllLines(Path.Combine(sLibrary, "textures.txt")).Select(Function(s) s.Replace("\", "/")))
+                Assert.Contains("Models\Sample Jet Red Heavy\Sample Jet Red Heavy.mdl", File.ReadAllText(Path.Combine(sLibrary, "Jets.xml")))
+                Assert.Equal({"Sample Jet Blue/texture/Sample Jet Blue", "Sample Jet Red Heavy/texture/Sample Jet Red Heavy"}, File.ReadAllLines(Path.Combine(sLibrary, "textures.txt")).Select(Function(s) s.Replace("\", "/")))
                 Dim names() As String = File.ReadAllLines(Path.Combine(sScenery, "scenery", "Jets.txt"))
                 Assert.Equal(2, names.Length)
-                Assert.Contains(names, Function(s) s.EndsWith(" Sample Jet Red"))
+                Assert.Contains(names, Function(s) s.EndsWith(" Sample Jet Red Heavy"))
                 Dim bgl As String = System.Text.Encoding.ASCII.GetString(File.ReadAllBytes(Path.Combine(sScenery, "scenery", "Jets.bgl")))
-                Assert.Contains("Sample Jet Red\sample_wing.bmp", bgl)
+                Assert.Contains("Sample Jet Red Heavy\sample_wing.bmp", bgl)
                 Assert.True(File.Exists(Path.Combine(sScenery, "texture", "Sample Jet Blue", "sample_body.bmp")))
-                Assert.True(File.Exists(Path.Combine(sScenery, "texture", "Sample Jet Red", "sample_wing.bmp")))
+                Assert.True(File.Exists(Path.Combine(sScenery, "texture", "Sample Jet Red Heavy", "sample_wing.bmp")))
             End Sub)
     End Sub
 

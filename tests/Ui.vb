@@ -84,9 +84,9 @@ Public Module Ui
         Application.DoEvents()
     End Sub
 
-    Public Function SampleFolder() As String
+    Public Function SampleFolder(Optional ByVal bPoseSlots As Boolean = True) As String
         Dim sFolder As String = IO.Path.Combine(IO.Path.GetTempPath(), "samm-sample-" & Guid.NewGuid().ToString("N").Substring(0, 8), "Sample_Jet")
-        SampleAircraft.WriteFolder(sFolder)
+        SampleAircraft.WriteFolder(sFolder, bPoseSlots)
         Return sFolder
     End Function
 End Module
