@@ -1269,8 +1269,9 @@ Public Class SAMM
     ''' <summary>
     ''' Writes the static .mdl, a copy of the aircraft model as "ACFile;&lt;name&gt;", and
     ''' TextureFilesUsed.txt into Models\&lt;base name&gt;, then moves textures to
-    ''' GetTexturePath() and writes (Enable Decal) or removes the decal bitmap there. AndAlso stops at the first failed write, so later files are not
-    ''' written. Returns False unless every step got through.
+    ''' GetTexturePath() and writes (Enable Decal) or removes the decal bitmap there. AndAlso
+    ''' stops at the first failed write, so later files are not written. Returns False unless
+    ''' every step got through.
     ''' </summary>
     Private Function SaveModelFile() As Boolean
         Dim sNNumber As String
