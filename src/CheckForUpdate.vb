@@ -89,20 +89,21 @@ Public Class CheckForUpdate
         Dim sProblemInfo As String = ""
         Dim nCount As Int32
         Dim result As MsgBoxResult
+        Dim vServer As Version = Nothing
         ClearTimer(tmrUpdate)
         Me.WindowState = FormWindowState.Minimized
         Try
             If (e.Cancelled = False) And (e.Error Is Nothing) Then
                 data = Split(e.Result, "|")
                 If (data.GetUpperBound(0) >= 1) AndAlso data(0).Trim <> "" AndAlso data(1).Trim <> "" Then
-                    If Not data(0).Equals(sLastChecked_Version) AndAlso String.Compare(data(0), "1.1.12", StringComparison.InvariantCultureIgnoreCase) > 0 Then
+                    If Not data(0).Equals(sLastChecked_Version) AndAlso Version.TryParse(data(0).Trim, vServer) AndAlso vServer > New Version("1.1.12") Then
                         result = 0
                         sURL = data(1).Trim
                         If sURL.EndsWith(".zip") Then
                             nCount = sURL.LastIndexOf("/")
                             sZipName = sURL.Substring(nCount + 1)
                             sZipSave = System.Windows.Forms.Application.StartupPath & "\" & sZipName
-                            If Not sURL.StartsWith("http://", System.StringComparison.OrdinalIgnoreCase) Then
+                            If Not (sURL.StartsWith("http://", System.StringComparison.OrdinalIgnoreCase) Or sURL.StartsWith("https://", System.StringComparison.OrdinalIgnoreCase)) Then
                                 sURL = sRemotePath & "/" & sURL
                             End If
                             urlUpdate = New Uri(sURL)
@@ -143,6 +144,8 @@ Public Class CheckForUpdate
                 Else
                     sProblemInfo = sCorrupt
                 End If
+            ElseIf e.Error IsNot Nothing AndAlso bConfirmNoUpdate Then
+                MsgBox(sMsg_NoConnection & vbCrLf & vbCrLf & e.Error.Message, MsgBoxStyle.Critical)
             End If
         Catch Excp As System.Net.WebException
             sProblemInfo = Excp.Message
@@ -185,6 +188,7 @@ Public Class CheckForUpdate
                 End If
             End If
         End If
+        wc.Dispose()
         If nReTrys >= 0 Then
             wc = New WebClient
             AddHandler wc.DownloadFileCompleted, AddressOf DownloadComplete

@@ -575,6 +575,7 @@ Module Common
                                 ' Listed container tags are entered by skipping only their 8-byte
                                 ' header, so the search carries on through their child sections.
                                 iOffset_RIFF += 8
+                                Continue Do
                             End If
                             Exit For
                         End If
@@ -707,6 +708,8 @@ Module Common
 
         Try
             ReadTextFile_List(sPath_Folder_Model & "\TextureFilesUsed.txt", listTextureFilesUsed)
+            ' A model folder with no texture folder has nothing to copy.
+            If Not FolderExists(sPath_Folder_Model & "\texture", False) Then Exit Try
             ' Only subfolders of the model's texture folder are scanned. Files lying directly in
             ' that folder are never copied.
             For Each sPath_Folder_Texture In My.Computer.FileSystem.GetDirectories(sPath_Folder_Model & "\texture")
@@ -728,7 +731,7 @@ Module Common
                         Else
                             sPath_To = sPath_Folder_To & "\" & GetLastPathElement(sPath_From)
                         End If
-                        bBreakOut = CopyFile(sPath_From, sPath_To, True) <= 0
+                        bBreakOut = bBreakOut Or CopyFile(sPath_From, sPath_To, True) <= 0
                     End If
                 Next
                 If bBreakOut Then Exit For
@@ -766,6 +769,8 @@ Module Common
 
         Dim i As Integer
 
+        ' CopyBytes takes iOffset ByRef and moves it past the bytes written, so each pass reads and
+        ' rescales the next value.
         For i = 0 To nCount - 1
             ' Dividing a single by an nScale of 0 gives infinity rather than an error.
             CopyBytes(BitConverter.GetBytes(BitConverter.ToSingle(data, iOffset) / nScale), data, 0, iOffset, 4)

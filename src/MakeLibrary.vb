@@ -53,22 +53,24 @@ Public Class MakeLibrary
         Dim bIsFocused_btnGo As Boolean = btnGo.Focused
         Dim bIsFocused_sceneryChkBox As Boolean = chkSaveAsScenery.Focused
         Dim bIsFocus_singleLevelChkbox As Boolean = chkSingleLevel.Focused
+        Dim bPrompt As Boolean = tbLibraryName.Text <> "" _
+           AndAlso Utilities.FolderExists(Application.StartupPath & "\Libraries\" & tbLibraryName.Text, False)
 
-        ' AndAlso means the overwrite prompt only appears for a non-empty name whose library
-        ' folder already exists. Cancel returns focus to the name box so the user can pick another
-        ' name.
-        If tbLibraryName.Text <> "" _
-           AndAlso Utilities.FolderExists(Application.StartupPath & "\Libraries\" & tbLibraryName.Text, False) _
+        ' The overwrite prompt only appears for a non-empty name whose library folder already
+        ' exists. Cancel returns focus to the name box so the user can pick another name. OK lets
+        ' the click that the prompt took (on Go or a check box) take effect here; with no prompt
+        ' that click goes through by itself.
+        If bPrompt _
            AndAlso MsgBox("Library """ & tbLibraryName.Text & """ already exists.  Overwrite it?", _
                           MsgBoxStyle.OkCancel) = MsgBoxResult.Cancel Then
 
             tbLibraryName.Focus()
 
-        ElseIf bIsFocused_btnGo Then
+        ElseIf bPrompt AndAlso bIsFocused_btnGo Then
             Call SaveLibrary()
-        ElseIf bIsFocus_singleLevelChkbox Then
+        ElseIf bPrompt AndAlso bIsFocus_singleLevelChkbox Then
             chkSingleLevel.Checked = Not chkSingleLevel.Checked
-        ElseIf bIsFocused_sceneryChkBox Then
+        ElseIf bPrompt AndAlso bIsFocused_sceneryChkBox Then
             chkSaveAsScenery.Checked = Not chkSaveAsScenery.Checked
         End If
 
@@ -155,7 +157,7 @@ Public Class MakeLibrary
                             sXML = sXML & "  <ModelData name=""" & _
                                     sXmlName & _
                                     """ sourceFile=""Models\" & _
-                                    lbBaseFolders.Items(iIndex).ToString & "\" & sName & """ />" & vbNewLine
+                                    System.Security.SecurityElement.Escape(lbBaseFolders.Items(iIndex).ToString & "\" & sName) & """ />" & vbNewLine
                             ' Each entry is "GUID name", with the 4-character ".mdl" removed, e.g.
                             ' "tower.mdl" becomes "tower". The name is safe to cut because of the
                             ' extension check above.
@@ -196,6 +198,7 @@ Public Class MakeLibrary
                                 ' Write out list of texture folders so SAMM can read it and create texture control files 
                                 ' when the library is loaded by FSX.
                                 For Each iIndex As Integer In lbBaseFolders.SelectedIndices
+                                    If Not Utilities.FolderExists(Common.sPath_Folder_Models & "\" & lbBaseFolders.Items(iIndex).ToString & "\texture", False) Then Continue For
                                     For Each sTextFolder In My.Computer.FileSystem.GetDirectories(Common.sPath_Folder_Models & "\" & lbBaseFolders.Items(iIndex).ToString & "\texture")
                                         ' Removes the models root and its separator to leave a
                                         ' relative path, e.g. "<models>\Base1\texture\x" becomes

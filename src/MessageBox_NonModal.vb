@@ -17,6 +17,10 @@ Public Class MessageBox_NonModal
         ' Timer.Interval must be at least 1, so a delay of 0 becomes 10 ms.
         If nDelay = 0 Then nDelay = 10
 
+        If tmrMB IsNot Nothing Then
+            tmrMB.Stop()
+            tmrMB.Dispose()
+        End If
         tmrMB = New Timer                               'Delay opening of the "non-modal" message box
         AddHandler tmrMB.Tick, AddressOf OpenMsgBox_NonModal
         tmrMB.Interval = nDelay
@@ -39,6 +43,7 @@ Public Class MessageBox_NonModal
     End Sub
 
     Private Shared Sub OpenBox(ByVal sMsg As String, ByVal nCloseAfter As Integer, ByVal bAbortBtn As Boolean)
+        tmrMessageBox.Stop()
         If frmMessageBox IsNot Nothing Then
             frmMessageBox.Close()
             frmMessageBox.Dispose()
@@ -54,6 +59,7 @@ Public Class MessageBox_NonModal
 
         ' A value of zero or less leaves the box open until CloseMsgBox or Abort.
         If nCloseAfter > 0 Then
+            RemoveHandler tmrMessageBox.Tick, AddressOf CloseMessageBox
             AddHandler tmrMessageBox.Tick, AddressOf CloseMessageBox
             tmrMessageBox.Interval = nCloseAfter
             tmrMessageBox.Start()
@@ -68,6 +74,7 @@ Public Class MessageBox_NonModal
     End Sub
 
     Private Shared Sub CloseBox()
+        tmrMessageBox.Stop()
         If frmMessageBox IsNot Nothing Then
             frmMessageBox.Close()
             frmMessageBox.Dispose()

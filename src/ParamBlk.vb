@@ -119,7 +119,7 @@ Partial Module ParamBlk
             sName As String = "", sType As String = "", iKey As Integer
         ' The DICT type code indexes this table. Code 0 is never used as a type because it marks a
         ' name continuation record.
-        Dim aTypes() As String = {"", "Float32", "UInt32", "String", "UInt16 ", "Guid", "Flags16", "Angl16"}
+        Dim aTypes() As String = {"", "Float32", "UInt32", "String", "UInt16", "Guid", "Flags16", "Angl16"}
         Dim sParam As New SPARAM("", "", Nothing, 0, 0)
 
         'Initialize structures
@@ -191,7 +191,7 @@ Partial Module ParamBlk
             End While
             ' The last entry's name has no typed record after it, so it is applied here once the
             ' loop ends.
-            If sName <> "" Then aParam(iOffset).Name = sName.Substring(0, (sName & "#").IndexOf("#"))
+            If sName <> "" Then aParam(iOffset).Name = If(sName.StartsWith("#"), sName, sName.Substring(0, (sName & "#").IndexOf("#")))
         End If
     End Sub
 
@@ -220,7 +220,7 @@ Partial Module ParamBlk
                         ' empty, and -1 when no parameter has this name.
                         i = -CInt(aParam(iParam).Value.ToString() <> "")
                     ElseIf sType.EndsWith("16") Then
-                        i = -CInt(CType(aParam(iParam).Value, Int16) <> 0)
+                        i = -CInt(CType(aParam(iParam).Value, Int32) <> 0)
                     Else
                         i = -CInt(CType(aParam(iParam).Value, Int32) <> 0)
                     End If
@@ -376,9 +376,9 @@ Partial Module ParamBlk
                 If aParam(iIndex).Name IsNot Nothing AndAlso aParam(iIndex).Name.Equals(sName, StringComparison.OrdinalIgnoreCase) Then
                     sType = aParam(iIndex).Type.ToUpper()
                     If sType.StartsWith("CHAR") Then
-                        ' A string must fit in Size characters. A longer one returns False without
-                        ' a message.
-                        SetParameterValue = (CType(oValue, String).Length() <= aParam(iIndex).Size)
+                        ' A string must be shorter than Size characters, as only Size - 1 are read
+                        ' back. A longer one returns False without a message.
+                        SetParameterValue = (CType(oValue, String).Length() < aParam(iIndex).Size)
                         If Not SetParameterValue Then Exit Try
                     ElseIf sType.EndsWith("16") Then
                         ' The conversion throws on out-of-range or non-numeric input. The Catch

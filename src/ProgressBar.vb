@@ -43,16 +43,18 @@ Public Class ProgressBar
     End Sub
 
     ''' <summary>
-    ''' Timer tick handler. The window is created once, then the timer is stopped and disposed so
-    ''' the tick cannot open it again.
+    ''' Timer tick handler. The window is created once, or takes the new settings when it is
+    ''' already open, then the timer is stopped and disposed so the tick cannot open it again.
     ''' </summary>
     Public Shared Sub CreateProgressBar_1(ByVal sender As Object, ByVal e As EventArgs)
         If frmProgressBar_1 Is Nothing Then
             frmProgressBar_1 = New ProgressBar
             OpenPB(frmProgressBar_1, nPBMax_1, nPBValue_1, sPBInform_1, sPBOwner_1)
-            tmrPB_1.Stop()
-            tmrPB_1.Dispose()
+        Else
+            ModifyPB(frmProgressBar_1, nPBMax_1, nPBValue_1, sPBInform_1)
         End If
+        tmrPB_1.Stop()
+        tmrPB_1.Dispose()
         Application.DoEvents()
     End Sub
 
@@ -60,9 +62,11 @@ Public Class ProgressBar
         If frmProgressBar_2 Is Nothing Then
             frmProgressBar_2 = New ProgressBar
             OpenPB(frmProgressBar_2, nPBMax_2, nPBValue_2, sPBInform_2, sPBOwner_2)
-            tmrPB_2.Stop()
-            tmrPB_2.Dispose()
+        Else
+            ModifyPB(frmProgressBar_2, nPBMax_2, nPBValue_2, sPBInform_2)
         End If
+        tmrPB_2.Stop()
+        tmrPB_2.Dispose()
         Application.DoEvents()
     End Sub
 
@@ -127,6 +131,7 @@ Public Class ProgressBar
     ''' </summary>
     Public Shared Sub CloseProgressBar_1()
         If frmProgressBar_1 IsNot Nothing Then
+            listPB.Remove(frmProgressBar_1)
             frmProgressBar_1.Close()
             frmProgressBar_1.Dispose()
             frmProgressBar_1 = Nothing
@@ -139,6 +144,7 @@ Public Class ProgressBar
 
     Public Shared Sub CloseProgressBar_2()
         If frmProgressBar_2 IsNot Nothing Then
+            listPB.Remove(frmProgressBar_2)
             frmProgressBar_2.Close()
             frmProgressBar_2.Dispose()
             frmProgressBar_2 = Nothing
@@ -162,6 +168,7 @@ Public Class ProgressBar
         pb.Text = "Static Aircraft .mdl Maker - Version 1.1.12"
         pb.Top = SAMM.Top + (SAMM.Size.Height \ 5) * listPB.Count
         pb.Left = SAMM.Left + (SAMM.Size.Width \ 5) * listPB.Count
+        listPB.Add(pb)
         pb.lblInform.Text = sInform
         ' Maximum is an Integer, so the Long is clamped before CInt to avoid an overflow
         ' exception.

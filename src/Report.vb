@@ -27,7 +27,11 @@ Public Class Report
         End While
 
         ' The window is created on the first tick, after the caller returns. OpenReport stops the
-        ' timer so this happens once.
+        ' timer so this happens once, and a second call before that tick replaces the timer.
+        If tmrReport IsNot Nothing Then
+            tmrReport.Stop()
+            tmrReport.Dispose()
+        End If
         tmrReport = New Timer
         AddHandler tmrReport.Tick, AddressOf OpenReport
         tmrReport.Interval = 10
@@ -107,14 +111,14 @@ Public Class Report
         If nPage_PrintPage = 1 Then
             e.Graphics.DrawString(Me.Text, font_PrintPage_Title, Brushes.Black, nLeftMargin + 25, nDeltaY)
             If lblReport.Text <> "" Then
-                e.Graphics.DrawString(lblReport.Text, Me.Font, Brushes.Black, nLeftMargin, nTopMargin + nPrintCount * nLineHeight)
+                e.Graphics.DrawString(lblReport.Text, font_PrintPage, Brushes.Black, nLeftMargin, nTopMargin + nPrintCount * nLineHeight)
                 nPrintCount += 2
             End If
         Else
             e.Graphics.DrawString(Me.Text & " (con't)", font_PrintPage_Title, Brushes.Black, nLeftMargin + 25, nDeltaY)
         End If
         Do While (i_PrintPage <= lines_PrintPage.GetUpperBound(0)) And (nPrintCount < nMaxLines)
-            e.Graphics.DrawString(lines_PrintPage(i_PrintPage), Me.Font, Brushes.Black, nLeftMargin, nTopMargin + nPrintCount * nLineHeight)
+            e.Graphics.DrawString(lines_PrintPage(i_PrintPage), font_PrintPage, Brushes.Black, nLeftMargin, nTopMargin + nPrintCount * nLineHeight)
             nPrintCount += 1
             i_PrintPage += 1
         Loop

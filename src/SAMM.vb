@@ -399,9 +399,9 @@ Public Class SAMM
         If bHas_CowlFlaps Then
             nValue = GetParameterValue_Obj_Int("cowl_flaps0")              'Not sure this is required?
 
-            bEnable_CowlFlaps = (GetParameterIndex("cowlflaps1") < 0 OrElse GetParameterValue_Obj_Int("cowlflaps1") = nValue) AndAlso _
-                                (GetParameterIndex("cowlflaps2") < 0 OrElse GetParameterValue_Obj_Int("cowlflaps2") = nValue) AndAlso _
-                                (GetParameterIndex("cowlflaps3") < 0 OrElse GetParameterValue_Obj_Int("cowlflaps3") = nValue)
+            bEnable_CowlFlaps = (GetParameterIndex("cowl_flaps1") < 0 OrElse GetParameterValue_Obj_Int("cowl_flaps1") = nValue) AndAlso _
+                                (GetParameterIndex("cowl_flaps2") < 0 OrElse GetParameterValue_Obj_Int("cowl_flaps2") = nValue) AndAlso _
+                                (GetParameterIndex("cowl_flaps3") < 0 OrElse GetParameterValue_Obj_Int("cowl_flaps3") = nValue)
 
         Else
             bEnable_CowlFlaps = False
@@ -1020,7 +1020,7 @@ Public Class SAMM
 
                                 bEnableSaveScenery = True
                                 bListing = True
-                                If Not sName_Static.StartsWith(sName_Static_Base, StringComparison.InvariantCultureIgnoreCase) Then        '2020-06-05 Notify and do not allow re-save if location of mdl does not match model name
+                                If Not sName_Static.StartsWith(GetLastPathElement(GetFolder(sPath_Static_Open)), StringComparison.InvariantCultureIgnoreCase) Then        '2020-06-05 Notify and do not allow re-save if location of mdl does not match model name
                                     MsgBox("This file does not appear to belong in this folder. It decompiles error-free, so you may continue to us it.  But, you " &
                                            "should ensure it uses the textures for """ & sName_Static_Base & """. You must change the static model Name to re-save to this folder.")
                                 End If
@@ -1503,6 +1503,9 @@ Save_Failed:
             bHas_CowlFlaps = False
             bHas_Pilot = False
             bHas_LODs = False
+            bHas_Gear = False
+            bHas_Engine = False
+            bHas_Decal = False
         Else
             listAnimations_Selected.Clear()
         End If

@@ -386,7 +386,7 @@ Public Class SaveScenery
                 "                 scale=""1.0"" />" & vbCrLf & _
                 "</SceneryObject>" & vbCrLf & _
                 vbCrLf & _
-                "<ModelData name=""" & sGuid & """ sourceFile=""" & sName_Static & ".mdl"" />" & vbCrLf & _
+                "<ModelData name=""" & sGuid & """ sourceFile=""" & System.Security.SecurityElement.Escape(sName_Static) & ".mdl"" />" & vbCrLf & _
                 "</FSData>"
                 If Utilities.WriteTextFile(sFileName_XML, sXML, False, False) Then
                     If Common.CompileBGL(sFileName_XML) Then

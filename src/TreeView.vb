@@ -417,9 +417,10 @@ Public Class TreeView
 
         'If no multi-select, make sure that if the current checked node checked property is true
         'by getting currently checked node, then unchecking it if exists.
-        If e.Node.Checked AndAlso Not bMultiSelect Then
-            ' With bMultiSelect off, checking a node unchecks the first other checked node found.
-            ' That uncheck runs this handler again and propagates in both directions.
+        If e.Node.Checked AndAlso Not bMultiSelect AndAlso e.Action <> TreeViewAction.Unknown Then
+            ' With bMultiSelect off, the user's check unchecks the first other checked node found;
+            ' the checks that it cascades to children and parents do not. That uncheck runs this
+            ' handler again and propagates in both directions.
             tvnIteration = GetFirstCheckedNode(tv.Nodes, e.Node)
             If Not tvnIteration Is Nothing Then
                 tvnIteration.Checked = False
@@ -799,7 +800,7 @@ Public Class TreeView
     Friend Sub AfterExpand_Path(ByRef tvn As TreeNode)
         'Processes overheads in specifying adequate information prior to or immediately after a node is
         'expanded and BEFORE the children of that node are accessed to be displayed.
-        Dim iProjectDest As Integer = -1
+        Dim iProjectDest As Integer = 0
         Try
             If Not tvn.FirstNode Is Nothing AndAlso tvn.FirstNode.Text = "" Then
                 'When iProjectDest < 0, and bfiles is enabled, we can assume files were not qualified in the access process
@@ -856,24 +857,30 @@ Public Class TreeView
                                         ' settles it, and only a result of exactly 1 adds the
                                         ' placeholder. With no such file the value stays 0 and the
                                         ' folder is drawn gray and keyed "empty".
-                                        If My.Computer.FileSystem.GetDirectories(sItem, FileIO.SearchOption.SearchTopLevelOnly).Count = 0 Then
-                                            'No folders exist; test for files.
-                                            Dim sFilesAtDir As ReadOnlyCollection(Of String) = My.Computer.FileSystem.GetFiles( _
-                                                sItem, FileIO.SearchOption.SearchTopLevelOnly, sFileTemplate)
-                                            For Each sTFile As String In sFilesAtDir
-                                                If (My.Computer.FileSystem.GetFileInfo(sTFile).Attributes _
-                                                        And (FileAttributes.System Or FileAttributes.Hidden)) = 0 Then
-                                                    If Not pQualify_File Is Nothing Then
-                                                        iProjectDest = pQualify_File(sTFile)
-                                                    Else : iProjectDest = 1
+                                        Try
+                                            If My.Computer.FileSystem.GetDirectories(sItem, FileIO.SearchOption.SearchTopLevelOnly).Count = 0 Then
+                                                'No folders exist; test for files.
+                                                Dim sFilesAtDir As ReadOnlyCollection(Of String) = My.Computer.FileSystem.GetFiles( _
+                                                    sItem, FileIO.SearchOption.SearchTopLevelOnly, sFileTemplate)
+                                                For Each sTFile As String In sFilesAtDir
+                                                    If (My.Computer.FileSystem.GetFileInfo(sTFile).Attributes _
+                                                            And (FileAttributes.System Or FileAttributes.Hidden)) = 0 Then
+                                                        If Not pQualify_File Is Nothing Then
+                                                            iProjectDest = pQualify_File(sTFile)
+                                                        Else : iProjectDest = 1
+                                                        End If
+                                                        If iProjectDest <> 0 Then
+                                                            GoTo ExpandAllowed
+                                                        End If
                                                     End If
-                                                    If iProjectDest <> 0 Then
-                                                        GoTo ExpandAllowed
-                                                    End If
-                                                End If
-                                            Next sTFile
-                                        Else : iProjectDest = 1
-                                        End If
+                                                Next sTFile
+                                            Else : iProjectDest = 1
+                                            End If
+                                        Catch ex As UnauthorizedAccessException
+                                            ' A subfolder that can't be read is still listed and
+                                            ' expandable; expanding it brings the access message.
+                                            iProjectDest = 1
+                                        End Try
 ExpandAllowed:
                                         If iProjectDest = 1 Then
                                             tvnChild.Nodes.Add("")
@@ -935,10 +942,10 @@ ExpandAllowed:
                                     End If
                                 Next sItem
                                 ' This runs only when the folder had files to test. If no child
-                                ' node was added at all, the expanded node itself is grayed and
-                                ' keyed "empty". Check propagation, click toggling and
+                                ' node was added after the placeholder, the expanded node itself is
+                                ' grayed and keyed "empty". Check propagation, click toggling and
                                 ' ProcessCheckedNode_Path then skip it.
-                                If tvn.FirstNode Is Nothing Then 'Nothing was qualfied to (be displayed)
+                                If tvn.FirstNode.NextNode Is Nothing Then 'Nothing was qualfied to (be displayed)
                                     'Exclude from tree as folder has no qualifying files.
                                     tvn.ForeColor = Color.Gray
                                     tvn.ImageKey = "empty"

@@ -205,7 +205,6 @@ Module Utilities
             Else
                 GetFileToOpen = ""
             End If
-            fd.Dispose()
         ElseIf Not (tbPath Is Nothing) Then
             ' On cancel, the text box keeps its text and that text is returned, so an earlier
             ' choice survives.
@@ -213,6 +212,7 @@ Module Utilities
         Else
             GetFileToOpen = ""
         End If
+        fd.Dispose()
     End Function
 
     ''' <summary>
@@ -437,6 +437,8 @@ Module Utilities
                     writer.Dispose()
                 End If
             End Try
+        Else
+            bError = True
         End If
 
         Return (bError = False)
@@ -499,10 +501,10 @@ Module Utilities
         If sPath <> "" Then
             If BackupFile(sPath) = True Then
                 Try
-                    ' File.Create replaces any existing contents, so the .bak copy made just
-                    ' before holds the previous data. Success means the position moved past
-                    ' nOffset.
-                    writer = System.IO.File.Create(sPath)
+                    ' The file is opened, or created when missing, and only the bytes written
+                    ' change; the .bak copy made just before holds the previous data. Success
+                    ' means the position moved past nOffset.
+                    writer = System.IO.File.Open(sPath, System.IO.FileMode.OpenOrCreate)
                     If Not writer Is Nothing Then
                         If nOffset = 0 OrElse writer.Seek(nOffset, System.IO.SeekOrigin.Begin) = nOffset Then
                             writer.Write(buffer, 0, nBytesToWrite)
@@ -797,7 +799,7 @@ Module Utilities
             ' Matching ignores case. Whatever follows the key must start with "=" once spaces are
             ' trimmed, so the key "size" does not match "sizeX = 1". Only the first matching line
             ' counts.
-            If sLine.StartsWith(sField, StringComparison.InvariantCultureIgnoreCase) AndAlso (sLine.Substring(sField.Length).Trim()(0) = "=") Then
+            If sLine.StartsWith(sField, StringComparison.InvariantCultureIgnoreCase) AndAlso sLine.Substring(sField.Length).Trim().StartsWith("=") Then
                 ' Only a quoted value is returned. An unquoted value gives a blank string.
                 Return GetStringValue(sLine, True)
             End If
@@ -1015,13 +1017,13 @@ Module Utilities
         If nBytes < 0 Then nBytes = bSource.Length
 
         aResult = New Byte(0 To nBytes - 1) {}
-        For i = 0 To Math.Min(nBytes, bSource.Length) - 1
+        For i = 0 To Math.Min(nBytes, bSource.Length - iOffset) - 1
             aResult(i) = bSource(iOffset)
             iOffset += 1
         Next
 
-        For i = i To nBytes - i - 1
-            aResult(iOffset) = 0
+        For i = i To nBytes - 1
+            aResult(i) = 0
         Next
         Return aResult
     End Function
