@@ -18,6 +18,10 @@ Public Class AircraftTests
                 Assert.Equal({"c_gear", "Door_Passenger", "engine0", "l_aileron", "l_gear", "l_spoiler", "r_gear", "r_spoiler"}, listAnimations_All.ToArray())
                 Assert.DoesNotContain("l_aileron", listAnimations_Selected)
                 Assert.Equal(7, listAnimations_Selected.Count)
+                ' An aircraft picked next without gear, engines or decal is not offered them.
+                PickTitle(SampleFolder(bGearEngineDecal:=False), 0)
+                Assert.False(Main.chkGearUp.Enabled Or Main.chkEngineOn.Enabled Or Main.chkDecal.Enabled)
+                Assert.True(Main.chkSpoilers.Enabled)
             End Sub)
     End Sub
 

@@ -123,6 +123,27 @@ Public Class ModelTests
     End Sub
 
     <Fact>
+    Public Sub TheNonModalBoxOpensOnceForTwoRequestsAndAnEarlierAutoCloseLeavesTheNextBoxOpen()
+        Run(Sub()
+                Main.Show()
+                MessageBox_NonModal.MsgBox_NonModal("first", 10, -1, False)
+                MessageBox_NonModal.MsgBox_NonModal("second", 10, -1, False)
+                Wait(200)
+                MessageBox_NonModal.CloseMsgBox()
+                Wait(200)
+                Assert.Empty(Application.OpenForms.OfType(Of MessageBox_NonModal)())
+                ' A save's confirmation closes by itself; a box opened after it stays.
+                MessageBox_NonModal.MsgBox_NonModal("saved", 0, 300, False)
+                Wait(100)
+                MessageBox_NonModal.CloseMsgBox()
+                MessageBox_NonModal.MsgBox_NonModal("stays", 0, -1, False)
+                Wait(500)
+                Assert.Equal("stays", Application.OpenForms.OfType(Of MessageBox_NonModal)().Single().lblMsg.Text)
+                MessageBox_NonModal.CloseMsgBox()
+            End Sub)
+    End Sub
+
+    <Fact>
     Public Sub OpeningAModelNotConvertedOrWithoutItsAircraftCopyIsRefused()
         Run(Sub()
                 SaveSample("4")

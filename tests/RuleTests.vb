@@ -54,4 +54,24 @@ Public Class RuleTests
         Assert.Equal({"static_cg_height", "static_pitch", "model_scale"}, ParamBlk.aParam.Where(Function(p) p.Name <> "").Select(Function(p) p.Name))
     End Sub
 
+    <Fact>
+    Public Sub ASixteenBitParameterWithItsTopBitSetReadsAsSet()
+        Common.data_AC = SampleAircraft.MakeModel()
+        ParamBlk.InitParamBlk(True)
+        ' Keep Crash Code stores crash_check as UShort 65535.
+        ParamBlk.aParam(ParamBlk.GetParameterIndex("crash_check")).Value = UShort.MaxValue
+        Assert.Equal(1, ParamBlk.ParameterValueSet("crash_check"))
+    End Sub
+
+    <Fact>
+    Public Sub FileWritesKeepOtherBytesAndReportFailureAndByteCopiesStopAtTheSourceEnd()
+        Dim sPath As String = IO.Path.Combine(IO.Path.GetTempPath(), "samm-block-" & Guid.NewGuid().ToString("N") & ".dat")
+        IO.File.WriteAllBytes(sPath, {1, 2, 3, 4, 5, 6})
+        Assert.True(Utilities.WriteDataFile(sPath, {9, 9}, 2, 2))
+        Assert.Equal(New Byte() {1, 2, 9, 9, 5, 6}, IO.File.ReadAllBytes(sPath))
+        Assert.False(Utilities.SaveMdlFile("", New Byte() {1}, 1, False))
+        Dim iOffset As Integer = 4
+        Assert.Equal(New Byte() {5, 6, 0, 0}, Utilities.GetBytes({1, 2, 3, 4, 5, 6}, iOffset, 4))
+    End Sub
+
 End Class

@@ -16,7 +16,7 @@ Public Module SampleAircraft
     Private code As New List(Of Byte)
     Private offsets As New Dictionary(Of String, Integer)
 
-    Public Sub WriteFolder(ByVal sFolder As String, Optional ByVal bPoseSlots As Boolean = True)
+    Public Sub WriteFolder(ByVal sFolder As String, Optional ByVal bPoseSlots As Boolean = True, Optional ByVal bGearEngineDecal As Boolean = True)
         Directory.CreateDirectory(Path.Combine(sFolder, "model"))
         File.WriteAllText(Path.Combine(sFolder, "aircraft.cfg"),
             "[fltsim.0]" & vbCrLf & "title=Sample Jet Blue" & vbCrLf & "model=" & vbCrLf & "texture=1" & vbCrLf & "atc_id=N123SA" & vbCrLf & vbCrLf &
@@ -26,7 +26,7 @@ Public Module SampleAircraft
         ' The program looks for Aircraft.cfg and reads aircraft.cfg: on a case-sensitive file system both are there.
         File.Copy(Path.Combine(sFolder, "aircraft.cfg"), Path.Combine(sFolder, "Aircraft.cfg"))
         File.WriteAllText(Path.Combine(sFolder, "model", "Model.cfg"), "[models]" & vbCrLf & "normal=sample_jet" & vbCrLf)
-        File.WriteAllBytes(Path.Combine(sFolder, "model", "sample_jet.mdl"), MakeModel(bPoseSlots))
+        File.WriteAllBytes(Path.Combine(sFolder, "model", "sample_jet.mdl"), MakeModel(bPoseSlots, bGearEngineDecal))
         For Each sTexture As String In New String() {"texture.1", "texture.2"}
             Directory.CreateDirectory(Path.Combine(sFolder, sTexture))
             For Each sName As String In Textures
@@ -79,8 +79,9 @@ Public Module SampleAircraft
         Emit(CShort(&HAE))
     End Sub
 
-    ''' <summary>Without bPoseSlots the DICT leaves out static_cg_height, static_pitch and model_scale.</summary>
-    Public Function MakeModel(Optional ByVal bPoseSlots As Boolean = True) As Byte()
+    ''' <summary>Without bPoseSlots the DICT leaves out static_cg_height, static_pitch and model_scale;
+    ''' without bGearEngineDecal it leaves out the gear and engine0, and the decal texture is a plain one.</summary>
+    Public Function MakeModel(Optional ByVal bPoseSlots As Boolean = True, Optional ByVal bGearEngineDecal As Boolean = True) As Byte()
         Dim dict As New List(Of Byte)
         Dim aParams(,) As Object = {{"gen_model", 2, 4, 4}, {"crash_check", 6, 8, 2}, {"parts_visible", 6, 10, 2},
             {"l_gear", 1, 12, 4}, {"r_gear", 1, 16, 4}, {"c_gear", 1, 20, 4}, {"l_spoiler", 1, 24, 4}, {"r_spoiler", 1, 28, 4},
@@ -93,6 +94,7 @@ Public Module SampleAircraft
         For i As Integer = 0 To aParams.GetUpperBound(0)
             offsets(aParams(i, 0)) = aParams(i, 2)
             If Not bPoseSlots And {44, 48, 146}.Contains(aParams(i, 2)) Then Continue For
+            If Not bGearEngineDecal And {12, 16, 20, 36}.Contains(aParams(i, 2)) Then Continue For
             dict.AddRange(BitConverter.GetBytes(CInt(aParams(i, 1))))
             dict.AddRange(BitConverter.GetBytes(CInt(aParams(i, 2))))
             dict.AddRange(BitConverter.GetBytes(CInt(aParams(i, 3))))
@@ -109,7 +111,7 @@ Public Module SampleAircraft
         Emit(CShort(&H39), CShort(0), CShort(offsets("gen_model")), CShort(ParamBlk.GEN_MODEL_OUTSIDE))
         Emit(CShort(&HB7), CShort(Textures.Length), 0)
         For Each sName As String In Textures
-            Emit(If(sName.EndsWith("_lm.bmp"), &H101, 1), 0, 0, 1.0F, sName)
+            Emit(If(sName.EndsWith("_lm.bmp"), &H101, 1), 0, 0, 1.0F, If(bGearEngineDecal Or sName <> Textures(2), sName, "sample_tail.bmp"))
         Next
         Emit(CShort(&HB6), CShort(1), 0)
         For i As Integer = 1 To 17

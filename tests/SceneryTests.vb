@@ -68,22 +68,32 @@ Public Class SceneryTests
                 SavedModel("Sample Jet Blue", 0)
                 ' The title Sample Jet Red "Heavy" gives a name without quotes, which the XML can hold.
                 SavedModel("Sample Jet Red Heavy", 1)
+                ' A model folder without a texture folder still goes into the library.
+                Directory.CreateDirectory(Path.Combine(sModels, "Bare"))
+                File.Copy(Path.Combine(sModels, "Sample Jet Blue", "Sample Jet Blue.mdl"), Path.Combine(sModels, "Bare", "Bare.mdl"), True)
+                Dim sLibrary As String = Path.Combine(Application.StartupPath, "Libraries", "Jets")
+                If Directory.Exists(sLibrary) Then Directory.Delete(sLibrary, True)
                 Common.sPath_Library_Save = sScenery
                 Handlers("DialogForm") = AddressOf ChooseFolder
                 Handlers("MakeLibrary") = Sub(frm)
                                               Dim dlg As MakeLibrary = CType(frm, MakeLibrary)
                                               dlg.lbBaseFolders.SelectedItems.Add("Sample Jet Blue")
                                               dlg.lbBaseFolders.SelectedItems.Add("Sample Jet Red Heavy")
+                                              dlg.lbBaseFolders.SelectedItems.Add("Bare")
+                                              dlg.tbLibraryName.Focus()
                                               dlg.tbLibraryName.Text = "Jets"
-                                              dlg.chkSaveAsScenery.Checked = True
+                                              ' Leaving the new name by a click on the check box: the box loses focus
+                                              ' to it, then the click ticks it.
+                                              dlg.chkSaveAsScenery.Focus()
+                                              Raise(dlg.tbLibraryName, "LostFocus")
+                                              Raise(dlg.chkSaveAsScenery, "Click")
                                               dlg.btnGo.PerformClick()
                                           End Sub
                 Main.btnMakeLibrary.PerformClick()
-                Dim sLibrary As String = Path.Combine(Application.StartupPath, "Libraries", "Jets")
                 Assert.Contains("Models\Sample Jet Red Heavy\Sample Jet Red Heavy.mdl", File.ReadAllText(Path.Combine(sLibrary, "Jets.xml")))
                 Assert.Equal({"Sample Jet Blue/texture/Sample Jet Blue", "Sample Jet Red Heavy/texture/Sample Jet Red Heavy"}, File.ReadAllLines(Path.Combine(sLibrary, "textures.txt")).Select(Function(s) s.Replace("\", "/")))
                 Dim names() As String = File.ReadAllLines(Path.Combine(sScenery, "scenery", "Jets.txt"))
-                Assert.Equal(2, names.Length)
+                Assert.Equal(3, names.Length)
                 Assert.Contains(names, Function(s) s.EndsWith(" Sample Jet Red Heavy"))
                 Dim bgl As String = System.Text.Encoding.ASCII.GetString(File.ReadAllBytes(Path.Combine(sScenery, "scenery", "Jets.bgl")))
                 Assert.Contains("Sample Jet Red Heavy\sample_wing.bmp", bgl)
@@ -118,13 +128,15 @@ Public Class SceneryTests
         Run(Sub()
                 Messages.Clear()
                 Assert.False(Common.CompileBGL(Path.Combine(sFolder, "bad.xml")))
-                Application.DoEvents()
-                Threading.Thread.Sleep(200)
-                Application.DoEvents()
+                ' A second report before the first window opens makes one window, once.
+                Assert.False(Common.CompileBGL(Path.Combine(sFolder, "bad.xml")))
+                Wait(200)
                 Dim report As Report = Application.OpenForms.OfType(Of Report)().Single()
                 Assert.Contains("is not a model file", report.tbReport.Text)
                 Assert.Contains("LibraryObject ""b"" names no ModelData", report.tbReport.Text)
                 report.Close()
+                Wait(100)
+                Assert.Empty(Application.OpenForms.OfType(Of Report)())
                 File.WriteAllText(Path.Combine(sFolder, "bad.xml"), "<FSData version=""9.0""><ModelData name=""a"" sourceFile=""gone.mdl"" /></FSData>")
                 Assert.False(Common.CompileBGL(Path.Combine(sFolder, "bad.xml")))
                 Assert.Contains(Messages, Function(s) s.Contains("ERROR") And s.Contains("gone.mdl"))

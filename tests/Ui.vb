@@ -15,6 +15,7 @@ Public Module Ui
     ' What a user does in a dialog, by the dialog's form type name; each runs once.
     Public Handlers As New Dictionary(Of String, Action(Of Form))
     Private host As Form
+    Private handlerFailure As Exception
 
     Public ReadOnly Property Main As SAMM
         Get
@@ -41,6 +42,7 @@ Public Module Ui
                         Dim tmr As New System.Windows.Forms.Timer With {.Interval = 100}
                         AddHandler tmr.Tick, AddressOf Answer
                         tmr.Start()
+                        handlerFailure = Nothing
                         Try
                             action()
                         Catch ex As Exception
@@ -48,6 +50,7 @@ Public Module Ui
                         Finally
                             tmr.Dispose()
                         End Try
+                        If failure Is Nothing Then failure = handlerFailure
                     End Sub)
         If failure IsNot Nothing Then Throw New Exception(failure.Message, failure)
     End Sub
@@ -57,8 +60,16 @@ Public Module Ui
             If Handlers.ContainsKey(frm.GetType().Name) And frm.Visible Then
                 Dim handler As Action(Of Form) = Handlers(frm.GetType().Name)
                 Handlers.Remove(frm.GetType().Name)
-                ' Posted, so that this tick ends and the dialogs the handler opens are answered too.
-                frm.BeginInvoke(handler, frm)
+                ' Posted, so that this tick ends and the dialogs the handler opens are answered too. A
+                ' failure in it closes the dialog and fails the test.
+                frm.BeginInvoke(New Action(Sub()
+                                               Try
+                                                   handler(frm)
+                                               Catch ex As Exception
+                                                   handlerFailure = ex
+                                                   frm.Close()
+                                               End Try
+                                           End Sub))
             ElseIf frm.GetType().Name = "MessageBoxForm" Then
                 Messages.Add(CStr(frm.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frm)))
                 frm.DialogResult = Reply
@@ -70,6 +81,14 @@ Public Module Ui
     Public Sub Raise(ByVal ctl As Control, ByVal sEvent As String)
         GetType(Control).GetMethod("On" & sEvent, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(ctl, New Object() {EventArgs.Empty})
         Application.DoEvents()
+    End Sub
+
+    ''' <summary>Lets the program's timers run for about nMs milliseconds.</summary>
+    Public Sub Wait(ByVal nMs As Integer)
+        For i As Integer = 1 To nMs \ 10
+            Thread.Sleep(10)
+            Application.DoEvents()
+        Next
     End Sub
 
     ''' <summary>Shows the main form on the sample aircraft folder and picks a title.</summary>
@@ -84,9 +103,9 @@ Public Module Ui
         Application.DoEvents()
     End Sub
 
-    Public Function SampleFolder(Optional ByVal bPoseSlots As Boolean = True) As String
+    Public Function SampleFolder(Optional ByVal bPoseSlots As Boolean = True, Optional ByVal bGearEngineDecal As Boolean = True) As String
         Dim sFolder As String = IO.Path.Combine(IO.Path.GetTempPath(), "samm-sample-" & Guid.NewGuid().ToString("N").Substring(0, 8), "Sample_Jet")
-        SampleAircraft.WriteFolder(sFolder, bPoseSlots)
+        SampleAircraft.WriteFolder(sFolder, bPoseSlots, bGearEngineDecal)
         Return sFolder
     End Function
 End Module
