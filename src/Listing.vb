@@ -37,7 +37,7 @@ Public Class Listing
     ''' <summary>
     ''' Lets the window repaint, then waits n milliseconds, before the caller goes on.
     ''' </summary>
-    Public Shared Sub a(ByVal n As Integer)
+    Public Shared Sub RefreshAndWait(ByVal n As Integer)
         If frmListing IsNot Nothing Then frmListing.Refresh()
         Application.DoEvents()
         Threading.Thread.Sleep(n)

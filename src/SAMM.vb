@@ -84,7 +84,7 @@ Public Class SAMM
         Initialize_OpCodes()
 
 
-        Me.Text = "Static Aircraft .mdl Maker - Version 1.1.12"
+        Me.Text = APP_TITLE
 
 
         rbAnimations_Auto.Checked = True            'avoids False-->True
@@ -173,24 +173,23 @@ Public Class SAMM
         Dim listSave As New List(Of String)
 
 
-        ' These key texts must match the INI_ constants read at load; a changed key silently
-        ' falls back to the default. Boolean values are written as "True" or "False", which is
-        ' what the reader compares against.
-        listSave.Add("Default Version is FS9=" & rbFS9.Checked.ToString)
-        listSave.Add("Default Version is FSX=" & rbFSX.Checked.ToString)
-        listSave.Add("Default Units(Posn) is DDdddd=" & bPosn_DDdddd.ToString)
-        listSave.Add("Default Units(Posn) is DDMMmm=" & bPosn_DDMMmm.ToString)
-        listSave.Add("Default Units(Posn) is DDMMSS=" & bPosn_DDMMSS.ToString)
-        listSave.Add("Default Units(Alt) is Ft=" & bUnits_Alt_Ft.ToString)
-        listSave.Add("Listings and Tools=" & chkListings.Checked)
-        listSave.Add("Last Folder - Scenery Save=" & sPath_Scenery_Save)
-        listSave.Add("Last Folder - Library Save=" & sPath_Library_Save)
-        listSave.Add("No Automatic Updates=" & bNoUpdateOnStartup.ToString)
-        listSave.Add("Last Update Checked=" & sLastChecked_Version)
-        listSave.Add("Default Model Posn - Lat=" & nDefault_Lat.ToString)
-        listSave.Add("Default Model Posn - Lon=" & nDefault_Lon.ToString)
-        listSave.Add("Default Model Posn - Hdg=" & nDefault_Hdg.ToString)
-        listSave.Add("Dedicated Textures=" & chkDedicatedTextures.Checked)
+        ' Boolean values are written as "True" or "False", which is what the reader compares
+        ' against.
+        listSave.Add(INI_DEFAULT_IS_FS9 & "=" & rbFS9.Checked.ToString)
+        listSave.Add(INI_DEFAULT_IS_FSX & "=" & rbFSX.Checked.ToString)
+        listSave.Add(INI_DEFAULT_POSN_IS_DDdddd & "=" & bPosn_DDdddd.ToString)
+        listSave.Add(INI_DEFAULT_POSN_IS_DDMMmm & "=" & bPosn_DDMMmm.ToString)
+        listSave.Add(INI_DEFAULT_POSN_IS_DDMMSS & "=" & bPosn_DDMMSS.ToString)
+        listSave.Add(INI_DEFAULT_DIST_FT & "=" & bUnits_Alt_Ft.ToString)
+        listSave.Add(INI_LISTINGS & "=" & chkListings.Checked)
+        listSave.Add(INI_LAST_SCENERY_SAVE & "=" & sPath_Scenery_Save)
+        listSave.Add(INI_LAST_LIBRARY_SAVE & "=" & sPath_Library_Save)
+        listSave.Add(INI_NO_AUTOMATIC_UPDATES & "=" & bNoUpdateOnStartup.ToString)
+        listSave.Add(INI_LAST_UPDATE_CHECKED & "=" & sLastChecked_Version)
+        listSave.Add(INI_DEFAULT_LAT & "=" & nDefault_Lat.ToString)
+        listSave.Add(INI_DEFAULT_LON & "=" & nDefault_Lon.ToString)
+        listSave.Add(INI_DEFAULT_HDG & "=" & nDefault_Hdg.ToString)
+        listSave.Add(INI_DEDICATED_TEXTURES & "=" & chkDedicatedTextures.Checked)
         WriteTextFile_List(Application.StartupPath & "\SAMM.ini", listSave)
 
 
@@ -228,17 +227,17 @@ Public Class SAMM
     ''' </summary>
     Private Sub EnableControls()
 
-        If Not (btnSave_bgl.Focused Or btnSave_bgl.Focused) Then            'Does not work if listing window has focus
+        If Not btnSave_bgl.Focused Then            'Does not work if listing window has focus
             If bListing Then
                 btnSave_mdl.Focus()
                 Listing.UpdateForm()
-                Listing.a(0)            'Allow form to update
+                Listing.RefreshAndWait(0)            'Allow form to update
                 bListing = False
                 Application.DoEvents()
                 Me.Activate()
             End If
             If sMsg_Confirm <> "" Then
-                MsgBox_NonModal(sMsg_Confirm, 0, 3000, False)
+                MsgBox_NonModal(sMsg_Confirm, 0, CONFIRM_MESSAGE_DURATION, False)
                 sMsg_Confirm = ""
             End If
         End If
@@ -746,7 +745,7 @@ Public Class SAMM
                             ' starts at +8. Only text carrying the SAMM marker is kept; any
                             ' other ISFT text becomes "".
                             sISFT = GetStringFromBytes(data_AC, nLoc_AC + 8, BitConverter.ToInt32(data_AC, nLoc_AC + 4))        '2020-06-21
-                            If sISFT.IndexOf("(Converted with SAMM)") < 0 Then
+                            If sISFT.IndexOf(STR_CONVERTED_WITH_SAMM) < 0 Then
                                 sISFT = ""
                             End If
                         Else
@@ -754,8 +753,8 @@ Public Class SAMM
                         End If
 
                         'Aircraft Model Geometry
-                        nStatic_cg_Height_M = CType(Val(GetAircraftCfgItem(listAircraftCfg, "[contact_points]", "static_cg_height")) / 3.28, Single)
-                        nStatic_Pitch = CType(Val(GetAircraftCfgItem(listAircraftCfg, "[contact_points]", "static_pitch")), Single)
+                        nStatic_cg_Height_M = Val(GetAircraftCfgItem(listAircraftCfg, "[contact_points]", "static_cg_height")) / 3.28
+                        nStatic_Pitch = Val(GetAircraftCfgItem(listAircraftCfg, "[contact_points]", "static_pitch"))
 
 
                         'Get the data from the aircraft.cfg
@@ -809,7 +808,7 @@ Public Class SAMM
                         ' Common.sTitle stays "".
                         If MakeStaticModel() Then                '2020-05-25 Must be true for title to be valid
                             Common.sTitle = sName_Static
-                            sTitle_Static = Common.sTitle & " (Static .mdl)"
+                            sTitle_Static = Common.sTitle & SUFFIX_STATIC
 
                             ' The same limit (64 minus nTextureName_Len) is checked in
                             ' EnableControls, tbName_LostFocus and SaveModelFile; keep all
@@ -875,7 +874,7 @@ Public Class SAMM
 
         If sender Is btnSelect_Static_Open Then
             GetFileToOpen(Me.tbPath_Static_Open, sPath_Static_Open, _
-                          "MDL Files (*.mdl)|*.mdl|All files (*.*)|*.*", False, _
+                          TEMPLATE_MDL & "|All files (*.*)|*.*", False, _
                           "Open Static Model")
         End If
 
@@ -905,12 +904,12 @@ Public Class SAMM
 
                 'Test for and parse out the AC file name and title
                 sISFT = GetStringFromBytes(data_Static, nPos + 8, BitConverter.ToInt32(data_Static, nPos + 4))       '2020-06-23
-                nPos = sISFT.IndexOf("(Converted with SAMM)")
+                nPos = sISFT.IndexOf(STR_CONVERTED_WITH_SAMM)
                 If nPos >= 0 Then
                     ' Example: "... (Converted with SAMM) plane.mdl|My Title" gives
                     ' sName_Mdl_AC "plane.mdl" and Common.sTitle "My Title". A bar at position
                     ' 0 leaves both unset.
-                    sISFT = sISFT.Substring(nPos + "(Converted with SAMM)".Length).Trim()
+                    sISFT = sISFT.Substring(nPos + STR_CONVERTED_WITH_SAMM.Length).Trim()
 
                     nBar = sISFT.IndexOf("|")
                     If nBar > 0 Then
@@ -948,7 +947,7 @@ Public Class SAMM
                         sName_Static_Base_Init = sName_Static_Base
 
                         If FolderExists(sPath_Textures_Source, False) Then
-                            sTitle_Static = sName_Static & " (Static .mdl)"
+                            sTitle_Static = sName_Static & SUFFIX_STATIC
                             bListing = True
 
                             'Get parameters and options (and scale) associated with the model being opened
@@ -962,9 +961,9 @@ Public Class SAMM
                             'Load the saved parameters
                             RestoreParamBlk(data_Static, nLoc_Static + 8 + BitConverter.ToInt32(data_Static, nLoc_Static + 10))
 
-                            nStatic_cg_Height_M = GetParameterValue_Sng(44)
-                            nStatic_Pitch = GetParameterValue_Sng(48)
-                            nScale = GetParameterValue_Int(146)
+                            nStatic_cg_Height_M = GetParameterValue_Sng(OFFSET_PARAM_STATIC_CG_HEIGHT)
+                            nStatic_Pitch = GetParameterValue_Sng(OFFSET_PARAM_STATIC_PITCH)
+                            nScale = GetParameterValue_Int(OFFSET_PARAM_SCALE)
 
 
                             'Set animations to default -- just to get the list; the old animations will be used
@@ -1013,7 +1012,7 @@ Public Class SAMM
                             ' contains, not from stored settings.
                             chkKillShadow.Checked = FindSectionInRIFF(data_Static, 0, "SHAD") > 0
                             chkKeepCrash.Checked = FindSectionInRIFF(data_Static, 0, "CRAS") > 0
-                            chkDecal.Checked = FileExists(sPath_Textures_Source & "\Decal_User_Decal.bmp", False)
+                            chkDecal.Checked = FileExists(sPath_Textures_Source & "\" & DECAL_USER, False)
 
 
                             If MakeStaticModel() Then                   'Set new animations
@@ -1235,8 +1234,6 @@ Public Class SAMM
         Dim MsgBoxResponse As MsgBoxResult
         Dim bProceed As Boolean
 
-        Dim sDummy As String
-
         If sName_Static = "" Then
             Exit Sub
         End If
@@ -1251,7 +1248,7 @@ Public Class SAMM
         bProceed = (MsgBoxResponse = MsgBoxResult.No) OrElse
                    (MsgBoxResponse = MsgBoxResult.Yes AndAlso SaveModelFile())
         If bProceed Then
-            sDummy = SaveScenery.Open(sName_Static)
+            SaveScenery.Open(sName_Static)
         End If
 
         EnableControls()
@@ -1475,9 +1472,9 @@ Save_Failed:
     ''' </summary>
     Private Sub GetCapabilities(ByRef data() As Byte)
         Dim bCovered() As Boolean
-        Dim nIndex1, nIndex2, nNextLoc, nGoTo As Integer
+        Dim iOffset, iEntry, nNextLoc, nEnd_BGL As Integer
         Dim myStack As New List(Of Integer)
-        Dim myGotoReturnStack As New List(Of Integer)
+        Dim myReturnStack As New List(Of Integer)
         Dim nOpCode As UInt16
         Dim nLoc As Integer
         Dim sName As String
@@ -1511,106 +1508,106 @@ Save_Failed:
         End If
 
 
-        nIndex1 = FindSectionInRIFF(data, 0, "BGL ")                'Start of static parameters (or data in ac.mdl)
+        iOffset = FindSectionInRIFF(data, 0, "BGL ")                'Start of static parameters (or data in ac.mdl)
 
-        If nIndex1 <> -1 Then
-            nGoTo = SectionEnd(data, nIndex1)
+        If iOffset <> -1 Then
+            nEnd_BGL = SectionEnd(data, iOffset)
 
             'Initialize the array of where the code has already looped thru
-            ReDim bCovered(nGoTo)
+            ReDim bCovered(nEnd_BGL)
 
             ' The first instruction sits 8 bytes past the section start, after the 4-byte tag
             ' and the 4-byte size.
-            myStack.Add(nIndex1 + 8)
+            myStack.Add(iOffset + 8)
             While myStack.Count > 0
                 ' Which queued path runs first does not change the result, because all paths
                 ' share bCovered.
-                nIndex1 = myStack(0)
+                iOffset = myStack(0)
                 myStack.RemoveAt(0)
 
 
                 'Find a loop start -- an if statement
-                Do While nIndex1 < nGoTo
+                Do While iOffset < nEnd_BGL
                     ' An offset already covered means the rest of this path has already been
                     ' read; drop the path.
-                    If bCovered(nIndex1) Then
+                    If bCovered(iOffset) Then
                         Exit Do
                     End If
-                    bCovered(nIndex1) = True
+                    bCovered(iOffset) = True
 
 
-                    nOpCode = BitConverter.ToUInt16(data, nIndex1)
+                    nOpCode = BitConverter.ToUInt16(data, iOffset)
                     ' By default the walk goes on to the next instruction; the cases below
                     ' replace nNextLoc for jumps and block ends.
-                    nNextLoc = nIndex1 + OpCodeSize(nOpCode, data, nIndex1)
+                    nNextLoc = iOffset + OpCodeSize(nOpCode, data, iOffset)
 
                     Select Case nOpCode
-                        Case &H22               'endif. Must be the end of the "else else" The Return from the Goto has already been encountered
-                            ' An endif resumes at the most recent fall-through saved by an
-                            ' else (last in, first out). With none saved, the path ends by
+                        Case OPCODE_BGL_RETURN
+                            ' A RETURN resumes at the most recent return address saved by a
+                            ' call (last in, first out). With none saved, the path ends by
                             ' jumping to the section end.
-                            If myGotoReturnStack.Count > 0 Then
-                                nNextLoc = myGotoReturnStack(myGotoReturnStack.Count - 1)
-                                myGotoReturnStack.RemoveAt(myGotoReturnStack.Count - 1)
+                            If myReturnStack.Count > 0 Then
+                                nNextLoc = myReturnStack(myReturnStack.Count - 1)
+                                myReturnStack.RemoveAt(myReturnStack.Count - 1)
                             Else
-                                nNextLoc = nGoTo
+                                nNextLoc = nEnd_BGL
                             End If
 
-                        Case &H39               'if. Does this code parse filter on .mdl type?
-                            sName = GetParameterName(data, nIndex1 + 4, -1)
+                        Case OPCODE_BGL_IFMSK
+                            sName = GetParameterName(data, iOffset + 4, -1)
                             ' In the aircraft model, code under gen_model or crash_check is
                             ' stepped over. Animations and flags found only there are not
                             ' counted.
                             If data Is data_AC And (sName.Equals("gen_model") Or sName.Equals("crash_check")) Then
-                                nNextLoc = JumpTo(data, nIndex1, nNextLoc)           'No code considered
+                                nNextLoc = JumpTo(data, iOffset, nNextLoc)           'No code considered
                             Else
                                 ' Both arms of the if are walked. The fall-through continues
                                 ' now, and the target at the 16-bit offset (relative to this
                                 ' opcode, stored at +2) is queued.
-                                myStack.Add(nIndex1 + BitConverter.ToInt16(data, nIndex1 + 2))      'Add what follows by
+                                myStack.Add(iOffset + BitConverter.ToInt16(data, iOffset + 2))      'Add what follows by
                             End If
 
-                        Case &H5F
+                        Case OPCODE_BGL_IFSIZEV
                             bHas_LODs = True
 
-                            myStack.Add(nIndex1 + BitConverter.ToInt16(data, nIndex1 + 2))      'Add what follows by
+                            myStack.Add(iOffset + BitConverter.ToInt16(data, iOffset + 2))      'Add what follows by
 
-                        Case &H24, &H1C         'setvar, sim/fsx
-                            myStack.Add(nIndex1 + BitConverter.ToInt16(data, nIndex1 + 2))      'Add what follows by
-                            If data Is data_AC AndAlso nOpCode = &H24 AndAlso GetParameterName(data, nIndex1 + 4, -1).StartsWith("engine", StringComparison.OrdinalIgnoreCase) Then
+                        Case OPCODE_BGL_IFIN1, OPCODE_BGL_IFIN2
+                            myStack.Add(iOffset + BitConverter.ToInt16(data, iOffset + 2))      'Add what follows by
+                            If data Is data_AC AndAlso nOpCode = OPCODE_BGL_IFIN1 AndAlso GetParameterName(data, iOffset + 4, -1).StartsWith("engine", StringComparison.OrdinalIgnoreCase) Then
                                 bHas_Engine = True
                             End If
 
-                        Case &HB3   'loop
-                            ' Same as the if, but this offset is 32-bit.
-                            myStack.Add(nIndex1 + BitConverter.ToInt32(data, nIndex1 + 2))      'Add what follows by
+                        Case OPCODE_BGL_IFINF1
+                            ' Same as IFMSK, but this displacement is 32-bit.
+                            myStack.Add(iOffset + BitConverter.ToInt32(data, iOffset + 2))      'Add what follows by
 
-                        Case &HD                'jump
+                        Case OPCODE_BGL_JUMP
                             ' A jump follows only its target; nothing between the jump and its
                             ' target is queued from here.
-                            nNextLoc = nIndex1 + BitConverter.ToInt16(data, nIndex1 + 2)
+                            nNextLoc = iOffset + BitConverter.ToInt16(data, iOffset + 2)
 
-                        Case &H88               'jumplong
-                            nNextLoc = nIndex1 + BitConverter.ToInt32(data, nIndex1 + 2)
+                        Case OPCODE_BGL_JUMP32
+                            nNextLoc = iOffset + BitConverter.ToInt32(data, iOffset + 2)
 
-                        Case &H23, &H46, &H3B       'else, elseif, else_if. skip thru the elseblock
-                            'ElseBlocks are always present; the goto though may not be
-                            myGotoReturnStack.Add(nNextLoc)             'Must follow this path sooner or later
-                            nNextLoc = nIndex1 + BitConverter.ToInt16(data, nIndex1 + 2)     'But, it is a jump anyway
+                        Case OPCODE_BGL_CALL, OPCODE_BGL_POINT_VICALL, OPCODE_BGL_VINSTANCE
+                            ' The return address is followed when the RETURN is met.
+                            myReturnStack.Add(nNextLoc)
+                            nNextLoc = iOffset + BitConverter.ToInt16(data, iOffset + 2)
 
-                        Case &H8A
-                            myGotoReturnStack.Add(nNextLoc)             'Must follow this path sooner or later
-                            nNextLoc = nIndex1 + BitConverter.ToInt32(data, nIndex1 + 2)     'But, it is a jump anyway
+                        Case OPCODE_BGL_CALL32
+                            myReturnStack.Add(nNextLoc)
+                            nNextLoc = iOffset + BitConverter.ToInt32(data, iOffset + 2)
 
-                        Case &HAD   'Animation
+                        Case OPCODE_BGL_ANIMATE
                             ' Every animation is listed, but only those whose 32-bit field at
                             ' +2 is -1 set a bHas_* flag below.
-                            sName = GetParameterName(data, nIndex1 + 6, BitConverter.ToInt32(data, nIndex1 + 2))
+                            sName = GetParameterName(data, iOffset + 6, BitConverter.ToInt32(data, iOffset + 2))
 
                             If data Is data_AC Then
                                 nAnimations += 1
 
-                                nLoc = BitConverter.ToInt32(data, nIndex1 + 2)
+                                nLoc = BitConverter.ToInt32(data, iOffset + 2)
                                 If nLoc = -1 Then
                                     ' First match wins, so the order of these tests matters.
                                     ' For example, "aux_gear" counts as gear, and any
@@ -1655,28 +1652,28 @@ Save_Failed:
                             End If
 
                             'Icons within this code block (displayed as an icon animation)
-                        Case &HB7               'lfdexticon
+                        Case OPCODE_BGL_TEXTURE_LIST
                             If data Is data_AC Then         'AC only. No Icons in a static model
                                 ' Entries are 80 bytes each, starting 8 bytes into the
                                 ' instruction, with a 64-byte name at +16. Only entries inside
                                 ' this one instruction (up to nNextLoc) are read.
-                                For nIndex2 = nIndex1 + 8 To nNextLoc - 1 Step 80
-                                    sName = GetStringFromBytes(data, nIndex2 + 16, 64)
-                                    If sName.Equals("DECAL_NNUMBER.BMP", StringComparison.OrdinalIgnoreCase) Then               '(can be an array)
+                                For iEntry = iOffset + 8 To nNextLoc - 1 Step SIZE_TEXTURE
+                                    sName = GetStringFromBytes(data, iEntry + 16, 64)
+                                    If sName.Equals(DECAL_NNUMBER, StringComparison.OrdinalIgnoreCase) Then               '(can be an array)
                                         bHas_Decal = True
                                         Exit For
                                     End If
                                 Next
                             End If
                     End Select
-                    nIndex1 = nNextLoc
+                    iOffset = nNextLoc
                 Loop
             End While
 
             If data Is data_AC Then
                 ' Crash code is found by searching the whole array for the opcode, not by the
                 ' walk above. Code skipped under crash_check still counts here.
-                bHas_CrashCode = FindOpCode(&H96, data, 1) > 0
+                bHas_CrashCode = FindOpCode(OPCODE_BGL_CRASH_START, data, 1) > 0
                 ' Sorted so the lists can be compared position by position when a saved model
                 ' is reopened.
                 listAnimations_All.Sort()

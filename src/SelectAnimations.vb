@@ -10,8 +10,8 @@ Public Class SelectAnimations
         frmAni = Nothing
     End Sub
     '===================================================================================================
-    Private Sub MakeLibrary_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Me.Text = "SAMM - Select Animations"
+    Private Sub SelectAnimations_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        Me.Text = APP_ABBREVIATION & " - Select Animations"
         For Each strAni As String In Common.listAnimations_All
             Me.lbAnimations.Items.Add(strAni)
             Me.lbAnimations.SetSelected(Me.lbAnimations.Items.Count - 1, Common.listAnimations_Selected.Contains(strAni))
