@@ -341,11 +341,10 @@ Module Common
 
     Friend Function JumpTo(ByRef data() As Byte, iOffset As Integer, iNext As Integer) As Integer
 
-        Dim lJump As Boolean
+        Dim bJump As Boolean
         Dim iTest As Integer
         Dim iFlags As Integer
         Dim index As Integer
-        Dim nParam As Integer
         Dim iParam As Integer
         Dim iOpCode As Integer
         Dim iMask As Integer
@@ -356,12 +355,12 @@ Module Common
         ' While the override is active with an index other than -1, every conditional takes its
         ' jump, whatever the parameter values are.
         If bOverride And iOverride <> -1 Then
-            lJump = True
+            bJump = True
         ElseIf iOpCode = OPCODE_BGL_IFINF1 Then
             ' The parameter index sits at +6 and the single-precision limits at +8 and +12. Values
             ' equal to either limit count as in range and do not jump.
             nValue = ParamBlk.GetParameterValue_Sng(BitConverter.ToInt16(data, iOffset + 6))
-            lJump = nValue < BitConverter.ToSingle(data, iOffset + 8) Or nValue > BitConverter.ToSingle(data, iOffset + 12)
+            bJump = nValue < BitConverter.ToSingle(data, iOffset + 8) Or nValue > BitConverter.ToSingle(data, iOffset + 12)
         Else
             iParam = BitConverter.ToInt16(data, iOffset + 4)
             ' An index past the parameter list cannot be tested, so the condition is treated as
@@ -391,22 +390,22 @@ Module Common
                         Next
                         iMask = iFlags And iMask
                     End If
-                    lJump = (iTest And iMask) = 0
+                    bJump = (iTest And iMask) = 0
                 Else
                     ' The limits at +6 and +8 are inclusive signed shorts. For IFIN2, a second
                     ' parameter at +10 must also fall within +12..+14, or the jump is taken.
-                    lJump = iTest < BitConverter.ToInt16(data, iOffset + 6) Or iTest > BitConverter.ToInt16(data, iOffset + 8)
-                    If iOpCode = OPCODE_BGL_IFIN2 And Not lJump Then
+                    bJump = iTest < BitConverter.ToInt16(data, iOffset + 6) Or iTest > BitConverter.ToInt16(data, iOffset + 8)
+                    If iOpCode = OPCODE_BGL_IFIN2 And Not bJump Then
                         iTest = ParamBlk.GetParameterValue_Int(BitConverter.ToInt16(data, iOffset + 10))
-                        lJump = iTest < BitConverter.ToInt16(data, iOffset + 12) Or iTest > BitConverter.ToInt16(data, iOffset + 14)
+                        bJump = iTest < BitConverter.ToInt16(data, iOffset + 12) Or iTest > BitConverter.ToInt16(data, iOffset + 14)
                     End If
                 End If
             Else
-                lJump = True
+                bJump = True
             End If
         End If
 
-        If lJump Then
+        If bJump Then
             ' The displacement counts from the start of this opcode. It is 32-bit at +2 for IFINF1
             ' and a signed 16-bit value at +2 for the others, so negative values jump backwards.
             If iOpCode = OPCODE_BGL_IFINF1 Then 'Long int
@@ -424,7 +423,7 @@ Module Common
         Dim vCallOpCode As New List(Of Integer)
         Dim vJumpOpCode As New List(Of Integer)
         Dim iTracing() As Boolean
-        Dim nStart_RIFF As Integer
+        Dim iOffset As Integer
         Dim nStart_BGL As Integer
         Dim nEnd_BGL As Integer
         Dim nNext As Integer
@@ -434,37 +433,37 @@ Module Common
 
         iPtr = -1
         nQty = 0
-        nStart_RIFF = FindSectionInRIFF(data, 0, "BGL ")
-        If nStart_RIFF > 0 Then
-            nStart_BGL = nStart_RIFF + 8 'Does not change
-            nEnd_BGL = SectionEnd(data, nStart_RIFF) 'Does not change
+        iOffset = FindSectionInRIFF(data, 0, "BGL ")
+        If iOffset > 0 Then
+            nStart_BGL = iOffset + 8 'Does not change
+            nEnd_BGL = SectionEnd(data, iOffset) 'Does not change
             ReDim iTracing(nEnd_BGL) 'Does not change
 
             'For each thread...
             vJumpOpCode.Add(nStart_BGL)
             Do Until vJumpOpCode.Count = 0
                 'Get next starting offset
-                nStart_RIFF = vJumpOpCode(0)
+                iOffset = vJumpOpCode(0)
                 vJumpOpCode.RemoveAt(0)
                 'Start tracing
-                Do While nStart_RIFF < nEnd_BGL
-                    i = BitConverter.ToUInt16(data, nStart_RIFF)
+                Do While iOffset < nEnd_BGL
+                    i = BitConverter.ToUInt16(data, iOffset)
                     If i = opcode Then
                         nQty += 1
                         If nQty = nOccurrence Then
-                            iPtr = nStart_RIFF
+                            iPtr = iOffset
                             Exit Do
                         End If
                     End If
                     ' The match is counted before this check. Marking each offset once makes loops
                     ' and shared code end the trace instead of cycling.
-                    If iTracing(nStart_RIFF) Then Exit Do 'Already processed
-                    iTracing(nStart_RIFF) = True
+                    If iTracing(iOffset) Then Exit Do 'Already processed
+                    iTracing(iOffset) = True
                     ' OpCodeSize returns -1 for an opcode outside the table and 0 for a table
                     ' entry with no size, so a step that does not move forward is treated as an
                     ' unknown opcode below.
-                    nNext = nStart_RIFF + OpCodeSize(i, data, nStart_RIFF)
-                    If nNext > nStart_RIFF Then
+                    nNext = iOffset + OpCodeSize(i, data, iOffset)
+                    If nNext > iOffset Then
                         bMsg_BadOpcode = False
                         Select Case i
                             Case OPCODE_BGL_RETURN
@@ -488,7 +487,7 @@ Module Common
                                 '(ELSE) 
                                 '07 (RETURN)
                                 '13 (EIF) 
-                                vJumpOpCode.Add(nStart_RIFF + BitConverter.ToInt16(data, nStart_RIFF + 2)) 'JUMP to (False), after condition
+                                vJumpOpCode.Add(iOffset + BitConverter.ToInt16(data, iOffset + 2)) 'JUMP to (False), after condition
                             Case OPCODE_BGL_IFINF1
                                 '02 (Last Instruction)
                                 '3F (Execute if in Range 1) 
@@ -497,30 +496,30 @@ Module Common
                                 'Dummy       SHORT
                                 'Value (Lower Limit)  SINGLE
                                 'Value (Upper Limit)  SINGLE
-                                vJumpOpCode.Add(nStart_RIFF + BitConverter.ToInt32(data, nStart_RIFF + 2)) 'JUMP to (False), after condition
+                                vJumpOpCode.Add(iOffset + BitConverter.ToInt32(data, iOffset + 2)) 'JUMP to (False), after condition
                             Case OPCODE_BGL_JUMP 'JUMP
-                                nNext = nStart_RIFF + BitConverter.ToInt16(data, nStart_RIFF + 2)
+                                nNext = iOffset + BitConverter.ToInt16(data, iOffset + 2)
                             Case OPCODE_BGL_JUMP32
                                 '88
                                 '6 bytes/6 bytes
                                 '00 00
                                 'SPARE
                                 'TARGET ADDRESS
-                                nNext = nStart_RIFF + BitConverter.ToInt32(data, nStart_RIFF + 2)
+                                nNext = iOffset + BitConverter.ToInt32(data, iOffset + 2)
                             Case OPCODE_BGL_CALL, OPCODE_BGL_POINT_VICALL, OPCODE_BGL_VINSTANCE 'CALL (Insert BGL Code)
-                                vCallOpCode.Add(nStart_RIFF + OpCodeSize(i, data, nStart_RIFF))
-                                nNext = nStart_RIFF + BitConverter.ToInt16(data, nStart_RIFF + 2)
+                                vCallOpCode.Add(iOffset + OpCodeSize(i, data, iOffset))
+                                nNext = iOffset + BitConverter.ToInt16(data, iOffset + 2)
                             Case OPCODE_BGL_CALL32
-                                vCallOpCode.Add(nStart_RIFF + OpCodeSize(i, data, nStart_RIFF))
-                                nNext = nStart_RIFF + BitConverter.ToInt32(data, nStart_RIFF + 2)
+                                vCallOpCode.Add(iOffset + OpCodeSize(i, data, iOffset))
+                                nNext = iOffset + BitConverter.ToInt32(data, iOffset + 2)
                         End Select
                     Else
-                        If Not listBadOpcodes.Contains(nStart_RIFF) Then
-                            listBadOpcodes.Add(nStart_RIFF)
+                        If Not listBadOpcodes.Contains(iOffset) Then
+                            listBadOpcodes.Add(iOffset)
                             If Not bMsg_BadOpcode Then
                                 ' One prompt per run of unknown opcodes, because a good opcode
                                 ' clears the flag. Cancel ends the whole application at once.
-                                If MsgBox("Unknown opcode (""" & i.ToString("x2") & """) at address 0h" & nStart_RIFF.ToString("x8") & ".", MsgBoxStyle.OkCancel) = MsgBoxResult.Cancel Then
+                                If MsgBox("Unknown opcode (""" & i.ToString("x2") & """) at address 0h" & iOffset.ToString("x8") & ".", MsgBoxStyle.OkCancel) = MsgBoxResult.Cancel Then
                                     End
                                 End If
                                 bMsg_BadOpcode = True
@@ -530,7 +529,7 @@ Module Common
                             nNext += 2
                         End If
                     End If
-                    nStart_RIFF = nNext
+                    iOffset = nNext
                 Loop
             Loop
 
@@ -681,7 +680,7 @@ Module Common
         If sErrMsg <> "" Then
             ' Multi-paragraph or long output goes to the scrollable report. Short output goes to a
             ' message box.
-            If sErrMsg.Substring(4).IndexOf(vbCrLf & vbCrLf) >= 0 OrElse sErrMsg.Length > TEXTURE2_NIGHT Then
+            If sErrMsg.Substring(4).IndexOf(vbCrLf & vbCrLf) >= 0 OrElse sErrMsg.Length > 256 Then
                 Report.ShowReport(sErrMsg, "", "Compiler Error Output")
             Else
                 MsgBox(sErrMsg, MsgBoxStyle.Critical)

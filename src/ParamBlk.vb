@@ -45,8 +45,8 @@ Partial Module ParamBlk
     Public Structure SFLAGS
         Public Mask As UInt16
         Public Name As String
-        Friend Sub New(ByVal sMask As UInt16, ByVal sName As String)
-            Mask = sMask
+        Friend Sub New(ByVal nMask As UInt16, ByVal sName As String)
+            Mask = nMask
             Name = sName
         End Sub
     End Structure
@@ -116,7 +116,7 @@ Partial Module ParamBlk
     '==========================================================================================================================
     Friend Sub InitParamBlk(ByVal bFullInit As Boolean)
         Dim iOffset_AC As Integer, iPrior As Integer, iOffset As Integer,
-            sName As String = "", sType As String = "", iKey As Integer
+            sName As String = "", sType As String = "", nSize As Integer
         ' The DICT type code indexes this table. Code 0 is never used as a type because it marks a
         ' name continuation record.
         Dim aTypes() As String = {"", "Float32", "UInt32", "String", "UInt16", "Guid", "Flags16", "Angl16"}
@@ -161,18 +161,18 @@ Partial Module ParamBlk
                     End While
                     ' The Int32 at +8 is the entry's size in bytes, and the one at +4 is its
                     ' offset in the block.
-                    iKey = BitConverter.ToInt32(data_AC, iOffset_AC + 8)
+                    nSize = BitConverter.ToInt32(data_AC, iOffset_AC + 8)
                     If iPrior >= 0 Then
                         ' A non-empty earlier NNumber replaces the dictionary default.
                         If aDict(iPrior).Name.Equals("NNumber", StringComparison.OrdinalIgnoreCase) AndAlso sNNumber_Old <> "" Then
-                            sParam = New SPARAM(aDict(iPrior).Name, aDict(iPrior).Type, aDict(iPrior).Flags, sNNumber_Old, iKey)
+                            sParam = New SPARAM(aDict(iPrior).Name, aDict(iPrior).Type, aDict(iPrior).Flags, sNNumber_Old, nSize)
                         Else
-                            sParam = New SPARAM(aDict(iPrior).Name, aDict(iPrior).Type, aDict(iPrior).Flags, aDict(iPrior).Value, iKey)
+                            sParam = New SPARAM(aDict(iPrior).Name, aDict(iPrior).Type, aDict(iPrior).Flags, aDict(iPrior).Value, nSize)
                         End If
                     Else
                         ' A GUID not in the dictionary still takes its slot, with no flags and a
                         ' value of 0. It gets a name only if name records follow.
-                        sParam = New SPARAM("", sType, Nothing, 0, iKey)
+                        sParam = New SPARAM("", sType, Nothing, 0, nSize)
                     End If
                     iOffset = BitConverter.ToInt32(data_AC, iOffset_AC + 4)
                     If iOffset >= aParam.Count() Then
@@ -180,14 +180,14 @@ Partial Module ParamBlk
                         ' cover every byte of this entry. An entry at offset 40 with size 4 makes
                         ' the upper bound 43 and the count 44. It only grows when the start offset
                         ' lies past the current end.
-                        ReDim Preserve aParam(iOffset + iKey - 1)
+                        ReDim Preserve aParam(iOffset + nSize - 1)
                         ' Slot 0 holds the running block length in bytes, not a parameter value.
                         aParam(0).Value = aParam.Count
                     End If
                     aParam(iOffset) = sParam
                     sName = ""
                 End If
-                iOffset_AC += 28
+                iOffset_AC += SIZE_DICTIONARY
             End While
             ' The last entry's name has no typed record after it, so it is applied here once the
             ' loop ends.
@@ -219,8 +219,6 @@ Partial Module ParamBlk
                         ' -CInt(True) is 1, so the result is 1 for a set value, 0 for zero or
                         ' empty, and -1 when no parameter has this name.
                         i = -CInt(aParam(iParam).Value.ToString() <> "")
-                    ElseIf sType.EndsWith("16") Then
-                        i = -CInt(CType(aParam(iParam).Value, Int32) <> 0)
                     Else
                         i = -CInt(CType(aParam(iParam).Value, Int32) <> 0)
                     End If
@@ -283,7 +281,6 @@ Partial Module ParamBlk
         ' Index 0 is excluded because that slot holds the block length.
         If iParam > 0 AndAlso
            iParam < aParam.Count() AndAlso
-           iParam < aParam.Count() AndAlso
            (Not bOverride Or iOverride = -1) AndAlso
            (aParam(iParam).Type IsNot Nothing) Then
             Return (CType(aParam(iParam).Value, Single))
@@ -332,7 +329,7 @@ Partial Module ParamBlk
                 End If
             End If
         Else
-            sIndex = "!*"
+            sIndex = BGL_ERROR
             sMask = ""
         End If
         Return (sIndex & sMask)
@@ -343,7 +340,7 @@ Partial Module ParamBlk
         Dim iIndex As Integer, sTemp As String
         If iOffset >= 2 And data.GetUpperBound(0) > iOffset Then
             iIndex = BitConverter.ToUInt16(data, iOffset)
-            GetParameterName = CType(iIndex, String) & "/0x" & Format(iIndex, "x")
+            GetParameterName = iIndex & "/0x" & Format(iIndex, "x")
             ' A zero variable base means a global variable, so the index is not looked up in
             ' aParam.
             If iVarBase = 0 Then
@@ -362,7 +359,7 @@ Partial Module ParamBlk
                 GetParameterName &= " (Unrecognized)"
             End If
         Else
-            GetParameterName = "!*"
+            GetParameterName = BGL_ERROR
         End If
     End Function
 
@@ -496,7 +493,7 @@ Partial Module ParamBlk
         For iIndex As Integer = 0 To aParam.Count() - 1
             If aParam(iIndex).Name <> "" Then
                 Dim sType As String = aParam(iIndex).Type.ToUpper()
-                Select Case sType.ToUpper()
+                Select Case sType
                     Case "INT16", "ANGL16"
                         bytesOut = BitConverter.GetBytes(CType(aParam(iIndex).Value, Int16))
                     Case "UINT16", "FLAGS16"

@@ -1063,8 +1063,6 @@ Module Utilities
         ' advanced.
         CopyBytes(data, aByte, iOffset, 0, 16)
         Try
-            Dim testGuid As Guid
-            testGuid = New Guid(aByte)
             Return New Guid(aByte)
         Catch ex As Exception
             Return Guid.Empty
