@@ -2,12 +2,11 @@ Imports System.IO
 
 Module AircraftCfg
     Public Function GetCfgFilePath(ByVal sVer As String) As String
-        Dim blnNotFound As Boolean = False
-        Dim Ptr, strType As Integer
+        Dim Ptr, iAppData As Integer
         Dim sPath_AppData As String = ""
 
-        For strType = 0 To 2
-            Select Case strType
+        For iAppData = 0 To 2
+            Select Case iAppData
                 Case 0
                     sPath_AppData = Application.UserAppDataPath.ToUpper
                 Case 1
@@ -297,16 +296,16 @@ Module AircraftCfg
     End Function
     Friend Function GetModelFilePath(ByVal sPath_ACFolder As String, ByVal sTitle As String) As String
         Dim listAircraftCfg, listModelCfg As New List(Of String)
-        Dim strK, strLine, strModelFilePath, strPath_Model As String
+        Dim strSuffix, strLine, strModelFilePath, strPath_Model As String
         Dim Ptr As Integer
         Dim sModelFilePath As String = ""
 
         If GetAircraftCfgByPath(sPath_ACFolder, listAircraftCfg) Then
 
             'Get model declaration file: Model.cfg
-            strK = GetAIDataItem(listAircraftCfg, sTitle, "model")
-            If strK <> "" Then strK = "." & strK
-            strPath_Model = sPath_ACFolder & "\model" & strK
+            strSuffix = GetAIDataItem(listAircraftCfg, sTitle, "model")
+            If strSuffix <> "" Then strSuffix = "." & strSuffix
+            strPath_Model = sPath_ACFolder & "\model" & strSuffix
 
             strModelFilePath = strPath_Model & "\Model.cfg"
             If Utilities.FileExists(strModelFilePath, False) Then
@@ -334,14 +333,14 @@ Module AircraftCfg
     'All other files will be ASSUMED to be in the same folder.
     Friend Function GetTextureFilePath(ByVal sPath_ACFolder As String, ByVal sTitle As String) As String
         Dim listAircraftCfg As New List(Of String)
-        Dim strK, sTexturePath As String
+        Dim strSuffix, sTexturePath As String
 
         If GetAircraftCfgByPath(sPath_ACFolder, listAircraftCfg) Then   'Get aircraft.cfg into memory.
-            strK = GetAIDataItem(listAircraftCfg, sTitle, "texture")
-            If strK <> "" Then strK = "." & strK
+            strSuffix = GetAIDataItem(listAircraftCfg, sTitle, "texture")
+            If strSuffix <> "" Then strSuffix = "." & strSuffix
             ' The folder is "texture" or "texture.<value>", returned with a trailing backslash, or
             ' "" if it does not exist.
-            sTexturePath = sPath_ACFolder & "\texture" & strK & "\"
+            sTexturePath = sPath_ACFolder & "\texture" & strSuffix & "\"
             If Not My.Computer.FileSystem.DirectoryExists(sTexturePath) Then sTexturePath = ""
         Else
             sTexturePath = ""
@@ -350,15 +349,15 @@ Module AircraftCfg
         Return sTexturePath
     End Function
     Friend Function GetImageFilePath(ByVal sPath_Folder_AC As String, ByRef listAircraftCfg As List(Of String), ByVal sTitle As String) As String
-        Dim strThumbnailPath, strK As String
+        Dim strThumbnailPath, strSuffix As String
         Dim listModelCfg As New List(Of String)
 
         strThumbnailPath = ""
 
         ' Uses the list passed in rather than rereading the cfg.
-        strK = GetAIDataItem(listAircraftCfg, sTitle, "texture")
-        If strK <> "" Then strK = "." & strK
-        strThumbnailPath = sPath_Folder_AC & "\texture" & strK & "\Thumbnail.jpg"
+        strSuffix = GetAIDataItem(listAircraftCfg, sTitle, "texture")
+        If strSuffix <> "" Then strSuffix = "." & strSuffix
+        strThumbnailPath = sPath_Folder_AC & "\texture" & strSuffix & "\Thumbnail.jpg"
         If Not My.Computer.FileSystem.FileExists(strThumbnailPath) Then strThumbnailPath = ""
 
         Return strThumbnailPath

@@ -39,7 +39,7 @@ Public Class CheckForUpdate
     End Sub
 
     Private Sub CheckUpdates_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Me.Text = "Static Aircraft .mdl Maker"
+        Me.Text = APP_NAME
         MakeTimer(tmrUpdate, 10, AddressOf GoCheck)
     End Sub
 
@@ -96,7 +96,7 @@ Public Class CheckForUpdate
             If (e.Cancelled = False) And (e.Error Is Nothing) Then
                 data = Split(e.Result, "|")
                 If (data.GetUpperBound(0) >= 1) AndAlso data(0).Trim <> "" AndAlso data(1).Trim <> "" Then
-                    If Not data(0).Equals(sLastChecked_Version) AndAlso Version.TryParse(data(0).Trim, vServer) AndAlso vServer > New Version("1.1.12") Then
+                    If Not data(0).Equals(sLastChecked_Version) AndAlso Version.TryParse(data(0).Trim, vServer) AndAlso vServer > New Version(APP_THIS_VERSION) Then
                         result = 0
                         sURL = data(1).Trim
                         If sURL.EndsWith(".zip") Then

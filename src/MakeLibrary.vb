@@ -20,7 +20,7 @@ Public Class MakeLibrary
     Private Sub MakeLibrary_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim sPath As String
 
-        Text = "SAMM - Make Object Library"
+        Text = APP_ABBREVIATION & " - Make Object Library"
 
         ' Assemble list of base folders and load them into the listbox control
         For Each sPath In My.Computer.FileSystem.GetDirectories(Application.StartupPath & "\Models", FileIO.SearchOption.SearchTopLevelOnly)
@@ -81,7 +81,7 @@ Public Class MakeLibrary
 
     Private Sub SaveLibrary() Handles btnGo.Click
         Dim sXML As String
-        Dim sName, sTextFolder As String
+        Dim sName, sTextureFolder As String
         Dim sGuid As System.Guid
         Dim lXMLNames As New List(Of String)
         Dim lFolders As New List(Of String)
@@ -199,11 +199,11 @@ Public Class MakeLibrary
                                 ' when the library is loaded by FSX.
                                 For Each iIndex As Integer In lbBaseFolders.SelectedIndices
                                     If Not Utilities.FolderExists(Common.sPath_Folder_Models & "\" & lbBaseFolders.Items(iIndex).ToString & "\texture", False) Then Continue For
-                                    For Each sTextFolder In My.Computer.FileSystem.GetDirectories(Common.sPath_Folder_Models & "\" & lbBaseFolders.Items(iIndex).ToString & "\texture")
+                                    For Each sTextureFolder In My.Computer.FileSystem.GetDirectories(Common.sPath_Folder_Models & "\" & lbBaseFolders.Items(iIndex).ToString & "\texture")
                                         ' Removes the models root and its separator to leave a
                                         ' relative path, e.g. "<models>\Base1\texture\x" becomes
                                         ' "Base1\texture\x".
-                                        lFolders.Add(sTextFolder.Substring(Common.sPath_Folder_Models.Length + 1))
+                                        lFolders.Add(sTextureFolder.Substring(Common.sPath_Folder_Models.Length + 1))
                                     Next
                                 Next
                                 If Utilities.WriteTextFile_List(sLibraryFolder & "\textures.txt", lFolders) Then

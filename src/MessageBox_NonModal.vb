@@ -50,7 +50,7 @@ Public Class MessageBox_NonModal
         End If
 
         frmMessageBox = New MessageBox_NonModal
-        frmMessageBox.Text = "Static Aircraft .mdl Maker - Version 1.1.12"
+        frmMessageBox.Text = APP_TITLE
         frmMessageBox.lblMsg.Text = sMsg
         frmMessageBox.btnAbort.Visible = bAbortBtn
         ' Centres over SAMM, e.g. a height of 600 and a box of 176 gives Top = SAMM.Top + 212.

@@ -165,7 +165,7 @@ Public Class ProgressBar
     ''' example, with SAMM 500 high and 2 entries, the window sits 200 below SAMM's top.
     ''' </summary>
     Private Shared Sub OpenPB(ByVal pb As ProgressBar, ByVal nMax As Long, ByVal nValue As Long, ByVal sInform As String, ByVal sOwner As String)
-        pb.Text = "Static Aircraft .mdl Maker - Version 1.1.12"
+        pb.Text = APP_TITLE
         pb.Top = SAMM.Top + (SAMM.Size.Height \ 5) * listPB.Count
         pb.Left = SAMM.Left + (SAMM.Size.Width \ 5) * listPB.Count
         listPB.Add(pb)

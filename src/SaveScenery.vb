@@ -26,7 +26,7 @@ Public Class SaveScenery
         Dim listXML As New List(Of String)
         Dim sFileName As String
 
-        Text = "SAMM - Place Static Model"
+        Text = APP_ABBREVIATION & " - Place Static Model"
 
         ' If no position format was saved, decimal degrees is used.
         If (Common.bPosn_DDdddd Or Common.bPosn_DDMMmm Or Common.bPosn_DDMMSS) Then
@@ -74,7 +74,7 @@ Public Class SaveScenery
         Dim bEnable As Boolean
 
         ' Only position and altitude are required. Pitch, bank and heading may be empty.
-        bEnable = CBool((tbLat.Text <> "") And (tbLon.Text <> "") And (tbAlt.Text <> ""))
+        bEnable = (tbLat.Text <> "") And (tbLon.Text <> "") And (tbAlt.Text <> "")
         btnGo.Enabled = bEnable
 
     End Sub
@@ -309,7 +309,7 @@ Public Class SaveScenery
                     End If
                     n2 = 0
                     While ((n1 + n2) < nLen)
-                        sChar = CStr(sPos.Substring(n1 + n2, 1).ToUpper)
+                        sChar = sPos.Substring(n1 + n2, 1).ToUpper
                         If (("0123456789.,ABCDEFGHIJKLMNOPQRSTUVWXYZ").IndexOf(sChar) >= 0) Then
                             Exit While
                         End If

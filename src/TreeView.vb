@@ -159,7 +159,7 @@ Public Class TreeView
     ''' out, and a positive result includes it. While testing whether a folder can expand, only a
     ''' result of exactly 1 makes it expandable.
     ''' </summary>
-    Public Shared pQualify_File As ProcessQualify_Dir = Nothing '      If in use, pointer to function to indicate a file
+    Public Shared pQualify_File As ProcessQualify_File = Nothing '      If in use, pointer to function to indicate a file
     '                                                        qualifies (selectable) or not selectable in the tree.
     '                                                        The pointer is null if either all files are
     '                                                        allowed files in the tree or no files are allowed in
@@ -582,10 +582,6 @@ Public Class TreeView
     End Sub
 
     Private Sub tv_NodeMouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeNodeMouseClickEventArgs) Handles tv.NodeMouseClick
-        If tv.SelectedNode Is e.Node Then
-            If e.Node.ImageKey.Equals("empty", StringComparison.InvariantCultureIgnoreCase) Then
-            End If
-        End If
     End Sub
 
 #End Region
@@ -622,7 +618,7 @@ Public Class TreeView
 
         MessageBox_NonModal.CloseMsgBox()
         If listSelected.Count = 0 AndAlso Not bTree_Airport Then
-            MessageBox_NonModal.MsgBox_NonModal("No files/folders found", 0, 2000, False)
+            MessageBox_NonModal.MsgBox_NonModal("No files/folders found", 0, CONFIRM_MSG_DURATION, False)
             Beep()
         End If
         Me.Close()
@@ -800,10 +796,10 @@ Public Class TreeView
     Friend Sub AfterExpand_Path(ByRef tvn As TreeNode)
         'Processes overheads in specifying adequate information prior to or immediately after a node is
         'expanded and BEFORE the children of that node are accessed to be displayed.
-        Dim iProjectDest As Integer = 0
+        Dim iQualified As Integer = 0
         Try
             If Not tvn.FirstNode Is Nothing AndAlso tvn.FirstNode.Text = "" Then
-                'When iProjectDest < 0, and bfiles is enabled, we can assume files were not qualified in the access process
+                'When iQualified < 0, and bfiles is enabled, we can assume files were not qualified in the access process
                 'complete; nodes expanded to show no files, as they don't qualify.
                 If Not tvn.ImageKey = "drive" Then
                     tvn.ImageKey = "folder_open"
@@ -825,7 +821,7 @@ Public Class TreeView
 
                     ' The bar is sized for every entry but advances only for visible ones and
                     ' stops early on abort, so it may close before reaching the end.
-                    ProgressBar.NewProgressBar_1(CType(sfiles.Count + sTFiles.Count, Integer), _
+                    ProgressBar.NewProgressBar_1(sfiles.Count + sTFiles.Count, _
                              "Expanding Node", "ExpandTreeview")
 
                     Dim tvnChild As TreeNode
@@ -842,15 +838,15 @@ Public Class TreeView
                                     ' and decides from its contents whether it can expand. A
                                     ' positive result adds it as a closed folder with no
                                     ' placeholder, so it is shown but cannot be expanded.
-                                    iProjectDest = pQualify_Dir(sItem)
-                                    If iProjectDest < 0 Then
+                                    iQualified = pQualify_Dir(sItem)
+                                    If iQualified < 0 Then
                                         Exit For
                                     End If
-                                Else : iProjectDest = 0
+                                Else : iQualified = 0
                                 End If
-                                If iProjectDest >= 0 Then
+                                If iQualified >= 0 Then
                                     tvnChild = tvn.Nodes.Add(Utilities.GetLastPathElement(sItem))
-                                    If iProjectDest = 0 Then '       can we expand?
+                                    If iQualified = 0 Then '       can we expand?
                                         ' One level down decides the placeholder. Any subfolder
                                         ' makes the folder expandable (1). With no subfolders, the
                                         ' first visible file the file qualifier rates non-zero
@@ -866,27 +862,27 @@ Public Class TreeView
                                                     If (My.Computer.FileSystem.GetFileInfo(sTFile).Attributes _
                                                             And (FileAttributes.System Or FileAttributes.Hidden)) = 0 Then
                                                         If Not pQualify_File Is Nothing Then
-                                                            iProjectDest = pQualify_File(sTFile)
-                                                        Else : iProjectDest = 1
+                                                            iQualified = pQualify_File(sTFile)
+                                                        Else : iQualified = 1
                                                         End If
-                                                        If iProjectDest <> 0 Then
+                                                        If iQualified <> 0 Then
                                                             GoTo ExpandAllowed
                                                         End If
                                                     End If
                                                 Next sTFile
-                                            Else : iProjectDest = 1
+                                            Else : iQualified = 1
                                             End If
                                         Catch ex As UnauthorizedAccessException
                                             ' A subfolder that can't be read is still listed and
                                             ' expandable; expanding it brings the access message.
-                                            iProjectDest = 1
+                                            iQualified = 1
                                         End Try
 ExpandAllowed:
-                                        If iProjectDest = 1 Then
+                                        If iQualified = 1 Then
                                             tvnChild.Nodes.Add("")
                                         End If
                                     End If
-                                    If iProjectDest > 0 Then
+                                    If iQualified > 0 Then
                                         tvnChild.ImageKey = "folder-closed"
                                         tvnChild.SelectedImageKey = "folder-closed"
                                         ' A new child takes its parent's check, so a checked
@@ -901,20 +897,20 @@ ExpandAllowed:
                                 ProgressBar.IncProgressBar_1(1)
                                 Application.DoEvents()
                                 ' A negative value from either qualifier ends this loop, and
-                                ' because iProjectDest stays negative, the file section below is
+                                ' because iQualified stays negative, the file section below is
                                 ' skipped too. Common.bAbort is polled once per folder, right
                                 ' after DoEvents lets pending input be handled.
-                                If (iProjectDest < 0) Or Common.bAbort Then
+                                If (iQualified < 0) Or Common.bAbort Then
                                     Exit For
                                 End If
                             End If
                         Next sItem
-                    Else : iProjectDest = 0
+                    Else : iQualified = 0
                     End If
 
 
                     '*** The following section updates file branches - - 
-                    If iProjectDest >= 0 Then
+                    If iQualified >= 0 Then
                         ' Files appear in the tree when bFiles is set or pQualify_File is given,
                         ' but ProcessCheckedNode_Path returns a single file only when bFiles is
                         ' set.
@@ -926,10 +922,10 @@ ExpandAllowed:
                                     If (My.Computer.FileSystem.GetFileInfo(sItem).Attributes And _
                                             (FileAttributes.System Or FileAttributes.Hidden)) = 0 Then
                                         If Not pQualify_File Is Nothing Then
-                                            iProjectDest = pQualify_File(sItem)
-                                        Else : iProjectDest = 1
+                                            iQualified = pQualify_File(sItem)
+                                        Else : iQualified = 1
                                         End If
-                                        If iProjectDest > 0 Then
+                                        If iQualified > 0 Then
                                             With tvn.Nodes.Add(Utilities.GetLastPathElement(sItem))
                                                 .ImageKey = "file"
                                                 .SelectedImageKey = "file"
@@ -982,7 +978,7 @@ ExpandAllowed:
     ''' or folder and is passed to GetFilesAndFolders.
     ''' </summary>
     Private Function ProcessCheckedNode_Path(ByVal tvn As TreeNode) As Boolean
-        Dim iProjectDest As Integer
+        Dim iQualified As Integer
         Dim sFile As String = ""
         If Not tvn.ImageKey.Equals("empty", StringComparison.InvariantCultureIgnoreCase) Then
             Try
@@ -1002,16 +998,16 @@ ExpandAllowed:
                 '***** Node is a single file *****************
                 If bFiles Then
                     If Not pQualify_File Is Nothing Then
-                        iProjectDest = pQualify_File(sFile)
+                        iQualified = pQualify_File(sFile)
                         ' A negative result stops the whole GetCheckedNodes walk, not just this
                         ' file.
-                        If iProjectDest < 0 Then
+                        If iQualified < 0 Then
                             ProcessCheckedNode_Path = False
                             Exit Function
                         End If
-                    Else : iProjectDest = 1
+                    Else : iQualified = 1
                     End If
-                    If iProjectDest > 0 Then
+                    If iQualified > 0 Then
                         listSelected.Add(sFile)
                     End If
                 End If
@@ -1036,7 +1032,7 @@ Exitfunction:
         If Common.bAbort Then Return False
         'Recursion subroutine.  Loading either files, directories or subdirectories into the list.
         Dim fError As Boolean = False
-        Dim iDest As Integer
+        Dim iQualified As Integer
         Dim sError As String = ""
         '*** Process files at next directory...
         Try
@@ -1057,20 +1053,20 @@ Exitfunction:
                         FileIO.SearchOption.SearchTopLevelOnly, sFileTemplate)
                     If (My.Computer.FileSystem.GetFileInfo(sTFile).Attributes And _
                             (FileAttributes.System Or FileAttributes.Hidden)) = 0 Then
-                        '___ For this file, if no file qualification function is present, iDest is
+                        '___ For this file, if no file qualification function is present, iQualified is
                         '    assumed to be > 0, and bqualified code is applied to all files.
                         If Not pQualify_File Is Nothing Then
-                            iDest = pQualify_File(sTFile)
+                            iQualified = pQualify_File(sTFile)
                             ' A negative result skips the rest of this folder's files. The
                             ' subfolders are still walked, and fError then makes the function
                             ' report the error and return False.
-                            If iDest < 0 Then
+                            If iQualified < 0 Then
                                 fError = True
                                 GoTo EndTFiles
                             End If
-                        Else : iDest = 1
+                        Else : iQualified = 1
                         End If
-                        If iDest > 0 Then
+                        If iQualified > 0 Then
                             listSelected.Add(sTFile)
                         End If
                     End If
