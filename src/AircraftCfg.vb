@@ -48,8 +48,6 @@ Module AircraftCfg
     Friend Function IsAircraftFolder(ByRef sDir As String) As Integer
         Dim sCfgFilePath As String = ""
         Dim listAircraftCfg As New List(Of String)
-        Dim bError As Boolean = False
-        Dim bIsEmpty As Boolean = False
 
         Try
             'Check that it is not a system nor a hidden folder.

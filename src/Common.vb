@@ -422,7 +422,7 @@ Module Common
     Friend Function FindOpCode(opcode As UInt16, ByRef data() As Byte, nOccurrence As Integer) As Integer
         Dim vCallOpCode As New List(Of Integer)
         Dim vJumpOpCode As New List(Of Integer)
-        Dim iTracing() As Boolean
+        Dim bTraced() As Boolean
         Dim iOffset As Integer
         Dim nStart_BGL As Integer
         Dim nEnd_BGL As Integer
@@ -437,7 +437,7 @@ Module Common
         If iOffset > 0 Then
             nStart_BGL = iOffset + 8 'Does not change
             nEnd_BGL = SectionEnd(data, iOffset) 'Does not change
-            ReDim iTracing(nEnd_BGL) 'Does not change
+            ReDim bTraced(nEnd_BGL) 'Does not change
 
             'For each thread...
             vJumpOpCode.Add(nStart_BGL)
@@ -457,8 +457,8 @@ Module Common
                     End If
                     ' The match is counted before this check. Marking each offset once makes loops
                     ' and shared code end the trace instead of cycling.
-                    If iTracing(iOffset) Then Exit Do 'Already processed
-                    iTracing(iOffset) = True
+                    If bTraced(iOffset) Then Exit Do 'Already processed
+                    bTraced(iOffset) = True
                     ' OpCodeSize returns -1 for an opcode outside the table and 0 for a table
                     ' entry with no size, so a step that does not move forward is treated as an
                     ' unknown opcode below.
@@ -549,7 +549,7 @@ Module Common
         Dim nNextSection As Integer
         Dim sTag As String
         Dim index As Integer
-        Dim aParams_RIFF_Tags() As String = {"EXTE", "MDLD", "VERB", "VISL", "LODE", "LODT", "PLAL", "ANIB", "XANL", "REFL"}
+        Dim aContainerTags() As String = {"EXTE", "MDLD", "VERB", "VISL", "LODE", "LODT", "PLAL", "ANIB", "XANL", "REFL"}
 
         If iOffset_RIFF >= 0 AndAlso iOffset_RIFF < data.GetUpperBound(0) _
         AndAlso GetStringFromBytes(data, iOffset_RIFF, 4).Equals("RIFF", StringComparison.OrdinalIgnoreCase) Then
@@ -563,10 +563,10 @@ Module Common
             ' read. The check for a value above 0 ends the walk when a size field sends the offset
             ' negative.
             Do While iOffset_RIFF > 0 And iOffset_RIFF < nNextSection - 7
-                For index = 0 To aParams_RIFF_Tags.Length - 1
-                    If aParams_RIFF_Tags(index).StartsWith(Chr(data(iOffset_RIFF))) Then
+                For index = 0 To aContainerTags.Length - 1
+                    If aContainerTags(index).StartsWith(Chr(data(iOffset_RIFF))) Then
                         sTag = GetStringFromBytes(data, iOffset_RIFF, 4)
-                        If sTag.Equals(aParams_RIFF_Tags(index), StringComparison.OrdinalIgnoreCase) Then
+                        If sTag.Equals(aContainerTags(index), StringComparison.OrdinalIgnoreCase) Then
                             If sTag.Equals(sSection, StringComparison.OrdinalIgnoreCase) Then
                                 FindSectionInRIFF = iOffset_RIFF
                                 Exit Function

@@ -815,18 +815,18 @@ Public Class TreeView
                     My.Computer.FileSystem.CurrentDirectory = sFolder & "\"
                 End If
                 Try '                Processes the node list.
-                    Dim sfiles = My.Computer.FileSystem.GetDirectories(sFolder, FileIO.SearchOption.SearchTopLevelOnly)
+                    Dim sSubFolders As ReadOnlyCollection(Of String) = My.Computer.FileSystem.GetDirectories(sFolder, FileIO.SearchOption.SearchTopLevelOnly)
                     Dim sTFiles As ReadOnlyCollection(Of String) = My.Computer.FileSystem.GetFiles(sFolder, _
                              FileIO.SearchOption.SearchTopLevelOnly, sFileTemplate)
 
                     ' The bar is sized for every entry but advances only for visible ones and
                     ' stops early on abort, so it may close before reaching the end.
-                    ProgressBar.NewProgressBar_1(sfiles.Count + sTFiles.Count, _
+                    ProgressBar.NewProgressBar_1(sSubFolders.Count + sTFiles.Count, _
                              "Expanding Node", "ExpandTreeview")
 
                     Dim tvnChild As TreeNode
-                    If sfiles.Count > 0 Then
-                        For Each sItem As String In sfiles
+                    If sSubFolders.Count > 0 Then
+                        For Each sItem As String In sSubFolders
                             'sItem is now the full path of the item under consideration.  NOTE: sItem is later converted to
                             'only the last component of the full path found.
                             If (My.Computer.FileSystem.GetDirectoryInfo(sItem).Attributes _
