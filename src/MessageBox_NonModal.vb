@@ -17,10 +17,7 @@ Public Class MessageBox_NonModal
         ' Timer.Interval must be at least 1, so a delay of 0 becomes 10 ms.
         If nDelay = 0 Then nDelay = 10
 
-        If tmrMB IsNot Nothing Then
-            tmrMB.Stop()
-            tmrMB.Dispose()
-        End If
+        ClearTimer(tmrMB)
         tmrMB = New Timer                               'Delay opening of the "non-modal" message box
         AddHandler tmrMB.Tick, AddressOf OpenMsgBox_NonModal
         tmrMB.Interval = nDelay

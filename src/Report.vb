@@ -28,10 +28,7 @@ Public Class Report
 
         ' The window is created on the first tick, after the caller returns. OpenReport stops the
         ' timer so this happens once, and a second call before that tick replaces the timer.
-        If tmrReport IsNot Nothing Then
-            tmrReport.Stop()
-            tmrReport.Dispose()
-        End If
+        ClearTimer(tmrReport)
         tmrReport = New Timer
         AddHandler tmrReport.Tick, AddressOf OpenReport
         tmrReport.Interval = 10
