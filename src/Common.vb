@@ -246,6 +246,11 @@ Module Common
 
     Friend Const STR_CONVERTED_WITH_SAMM = "(Converted with SAMM)"
 
+    ''' <summary>
+    ''' RIFF sections that hold other sections; the section walkers enter them.
+    ''' </summary>
+    Friend ReadOnly aContainerTags() As String = {"EXTE", "MDLD", "VERB", "VISL", "LODE", "LODT", "PLAL", "ANIB", "XANL", "REFL"}
+
 #End Region
 
 #Region "       bgl Routines"
@@ -549,7 +554,6 @@ Module Common
         Dim nNextSection As Integer
         Dim sTag As String
         Dim index As Integer
-        Dim aContainerTags() As String = {"EXTE", "MDLD", "VERB", "VISL", "LODE", "LODT", "PLAL", "ANIB", "XANL", "REFL"}
 
         If iOffset_RIFF >= 0 AndAlso iOffset_RIFF < data.GetUpperBound(0) _
         AndAlso GetStringFromBytes(data, iOffset_RIFF, 4).Equals("RIFF", StringComparison.OrdinalIgnoreCase) Then

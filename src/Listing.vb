@@ -86,6 +86,11 @@ Public Class Listing
         iEnd = SectionSize(data, 0)
         Do While iOffset > 0 And iOffset < iEnd - 7
             sTag = GetStringFromBytes(data, iOffset, 4)
+            If aContainerTags.Contains(sTag) Then
+                AddLine(SectionHeader(data, iOffset, 0, ""), data, iOffset, 8)
+                iOffset += 8
+                Continue Do
+            End If
             Select Case sTag
                 Case "DICT"
                     AddLine(SectionHeader(data, iOffset, SIZE_DICTIONARY, "parameters"), data, iOffset, SectionSize(data, iOffset))
@@ -98,10 +103,6 @@ Public Class Listing
                 Case "BGL "
                     AddLine(SectionHeader(data, iOffset, 0, ""), data, iOffset, SectionSize(data, iOffset))
                     ListCode(data, iOffset)
-                Case "EXTE", "MDLD", "VERB", "VISL", "LODE", "LODT", "PLAL", "ANIB", "XANL", "REFL"
-                    AddLine(SectionHeader(data, iOffset, 0, ""), data, iOffset, 8)
-                    iOffset += 8
-                    Continue Do
                 Case Else
                     AddLine(SectionHeader(data, iOffset, 0, ""), data, iOffset, SectionSize(data, iOffset))
             End Select

@@ -198,8 +198,9 @@ Public Class MakeLibrary
                                 ' Write out list of texture folders so SAMM can read it and create texture control files 
                                 ' when the library is loaded by FSX.
                                 For Each iIndex As Integer In lbBaseFolders.SelectedIndices
-                                    If Not Utilities.FolderExists(Common.sPath_Folder_Models & "\" & lbBaseFolders.Items(iIndex).ToString & "\texture", False) Then Continue For
-                                    For Each sTextureFolder In My.Computer.FileSystem.GetDirectories(Common.sPath_Folder_Models & "\" & lbBaseFolders.Items(iIndex).ToString & "\texture")
+                                    Dim sPath_Texture As String = Common.sPath_Folder_Models & "\" & lbBaseFolders.Items(iIndex).ToString & "\texture"
+                                    If Not Utilities.FolderExists(sPath_Texture, False) Then Continue For
+                                    For Each sTextureFolder In My.Computer.FileSystem.GetDirectories(sPath_Texture)
                                         ' Removes the models root and its separator to leave a
                                         ' relative path, e.g. "<models>\Base1\texture\x" becomes
                                         ' "Base1\texture\x".
